@@ -344,7 +344,7 @@ Partial Public Class frmStorico
         lastDir = CNF.LeggiNodo("Salva", "LastDir", "None")
         ' The "None" default never exists as a folder, so a missing setting falls back to the
         ' Desktop.
-        If Not Directory.Exists(lastDir) Then lastDir = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+        If Not IO.Directory.Exists(lastDir) Then lastDir = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
 
         '... Prepara i filtri
         filT = gR.GetString("GEN.LogCsv", ci)

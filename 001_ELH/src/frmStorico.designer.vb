@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports ZALVAREX.Tools
-Imports ZALVAREX.Win.TrendComponent
+Imports CSTSOFT.Win.TrendComponent
 Imports System.Threading
 
 Partial Class frmStorico
@@ -36,11 +36,11 @@ Partial Class frmStorico
         MyBase.Dispose(disposing)
     End Sub
 
-    Friend WithEvents g01trk01 As ZALVAREX.Win.TrendComponent.TrackItem
-    Friend WithEvents g01trk01scale01 As ZALVAREX.Win.TrendComponent.ScaleItem
+    Friend WithEvents g01trk01 As CSTSOFT.Win.TrendComponent.TrackItem
+    Friend WithEvents g01trk01scale01 As CSTSOFT.Win.TrendComponent.ScaleItem
     Friend WithEvents pnlLegenda As System.Windows.Forms.Panel
     Friend WithEvents pnlMedie As System.Windows.Forms.Panel
-    Friend WithEvents grG1 As ZALVAREX.Win.TrendComponent.Trend
+    Friend WithEvents grG1 As CSTSOFT.Win.TrendComponent.Trend
     Friend WithEvents ttTrend As System.Windows.Forms.ToolTip
     Friend WithEvents pnlSfLegenda As System.Windows.Forms.Panel
     Friend WithEvents lblLeg01 As System.Windows.Forms.Label
@@ -95,7 +95,7 @@ Partial Class frmStorico
     Friend WithEvents pbProgress As System.Windows.Forms.ProgressBar
     Friend WithEvents pbPrint As System.Windows.Forms.PictureBox
     Friend WithEvents dlgPrint As System.Windows.Forms.PrintDialog
-    Friend WithEvents g01bi01 As ZALVAREX.Win.TrendComponent.BandItem
+    Friend WithEvents g01bi01 As CSTSOFT.Win.TrendComponent.BandItem
     Friend WithEvents mnuXBand As System.Windows.Forms.MenuItem
     Friend WithEvents mnuStoricoLegenda As System.Windows.Forms.MenuItem
     Friend WithEvents pbHome As System.Windows.Forms.PictureBox
