@@ -1,0 +1,105 @@
+Imports System.IO
+
+Public Class OpenLogTests
+
+    <Fact> Public Sub OpeningALogDrawsItAndGivesItsStatistics()
+        OpenLog(WriteLog("three.csv", 40))
+
+        Assert.Equal(3, dataReaded.varsCount)
+        Assert.Equal(40, dataReaded.dateCount)
+        Assert.Equal("AAD", dataReaded.varType)
+        Assert.Equal(10.0 / 86400, dataReaded.dateStep, 9)
+        Assert.Equal(VariableType.Discrete, Variabile(2).Type)
+        Assert.False(Variabile(3).Used)
+        Assert.Equal("Water", fHIS.lblLeg01.Text)
+        Assert.Equal(3, fHIS.grG1.Vars.Count)
+        Assert.Equal(2, fHIS.grG1.Tracks.Count)
+        Assert.Equal(139.0, fHIS.grG1.Vars(0).StatMax)
+        ' Automatic scale: 10% margin around all the variables
+        Assert.Equal(Math.Round(139 + 13.9), fHIS.g01trk01scale01.DisplayMax)
+        Assert.Equal(dataReaded.dateLast.ToOADate, fHIS.grG1.XDisplayMax, 9)
+        Assert.Equal(dataReaded.dateFirst.ToOADate, fHIS.grG1.XDisplayMin, 9)
+
+        fHIS.DisplayStatistic(0)
+        Assert.Equal("139", fHIS.lblMax.Text)
+        Assert.Equal("100", fHIS.lblMin.Text)
+        Assert.Equal(Format(119.5, "0"), fHIS.lblAvrg.Text)
+        Assert.Equal("139", fHIS.lblMaxVisible.Text)
+    End Sub
+
+    <Fact> Public Sub StatisticsOfTheShownSpanFollowTheTimeAxis()
+        OpenLog(WriteLog("span.csv", 40))
+        Dim first As Double = dataReaded.dateFirst.ToOADate
+        fHIS.grG1.cstSetXDisplay(first, first + 9 * dataReaded.dateStep)
+
+        fHIS.DisplayStatistic(0)
+        Assert.Equal("109", fHIS.lblMaxVisible.Text)
+        Assert.Equal("100", fHIS.lblMinVisible.Text)
+        Assert.Equal("139", fHIS.lblMax.Text)
+
+        fHIS.DisplayStatistic(-1)
+        Assert.Equal(String.Empty, fHIS.lblMax.Text)
+        Assert.Equal(String.Empty, fHIS.lblAvrgVisible.Text)
+    End Sub
+
+    <Fact> Public Sub ClickingALegendLabelSelectsItsVariable()
+        OpenLog(WriteLog("legend.csv", 20))
+        CallPrivate(fHIS, "lblLeg_MouseDown", fHIS.lblLeg01, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+        Assert.Equal(1, fHIS.selectedVar)
+        Assert.Equal(Format(19 / 4, "0"), fHIS.lblMax.Text)
+    End Sub
+
+    <Theory>
+    <InlineData("Version;2.10", 1, "a single sample has no interval")>
+    <InlineData("Version;9.99", 20, "a newer layout")>
+    <InlineData("Versione", 20, "no version")>
+    <InlineData("", 20, "bad type letter")>
+    <InlineData("", 20, "short data line")>
+    <InlineData("", 20, "value that is not a number")>
+    <InlineData("", 20, "time going back")>
+    <InlineData("", 0, "missing file")>
+    Public Sub FileConvertRefusesWhatItCannotRead(ByVal header As String, ByVal samples As Integer, ByVal fault As String)
+        Start()
+        Dim file As String = WriteLog("bad.csv", samples, If(header = "", "Version;2.10", header))
+        Dim lines As List(Of String) = IO.File.ReadAllLines(file).ToList()
+        Select Case fault
+            Case "bad type letter" : lines(2) = "Type;;A;X;D"
+            Case "short data line" : lines(8) = lines(8).Substring(0, lines(8).LastIndexOf(";"))
+            Case "value that is not a number" : lines(8) = lines(8) & "x"
+            Case "time going back" : lines(4) = lines(3)
+            Case "missing file" : IO.File.Delete(file)
+        End Select
+        If IO.File.Exists(file) Then IO.File.WriteAllLines(file, lines)
+        Assert.False(fHIS.FileConvert(file), fault)
+    End Sub
+
+    <Fact> Public Sub LegendAndStatisticsPanelsAreKeptInTheSettings()
+        Start()
+        fHIS.mnuStoricoLegenda.PerformClick()
+        Assert.False(fHIS.pnlLegenda.Visible)
+        Assert.False(fHIS.mnuStoricoData.Checked)
+        CNF.ApriFile("")
+        Assert.Equal("False", CNF.LeggiNodo("Menu", "mnuStoricoLegenda.Checked", ""))
+        Assert.Equal("False", CNF.LeggiNodo("Menu", "mnuStoricoData.Checked", ""))
+
+        fHIS.mnuStoricoLegenda.PerformClick()
+        fHIS.mnuStoricoData.PerformClick()
+        Assert.True(fHIS.pnlLegenda.Visible)
+        CNF.ApriFile("")
+        Assert.Equal("True", CNF.LeggiNodo("Menu", "mnuStoricoData.Checked", ""))
+        Assert.Equal("True", CNF.LeggiNodo("Generale", "EasyLogHis_Open", ""))
+    End Sub
+
+    <Fact> Public Sub EditingTheYAxisEndChangesTheScale()
+        OpenLog(WriteLog("axis.csv", 20))
+        fHIS.txtYMax.Text = "500"
+        CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtYMax, EventArgs.Empty)
+        Assert.Equal(500.0, fHIS.g01trk01scale01.DisplayMax)
+
+        ' A maximum below the minimum is ignored
+        fHIS.txtYMax.Text = "-1000"
+        CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtYMax, EventArgs.Empty)
+        CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtYMax, EventArgs.Empty)
+        Assert.Equal(500.0, fHIS.g01trk01scale01.DisplayMax)
+    End Sub
+End Class

@@ -1,0 +1,59 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Resources
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' Starts ELH the way Sub Main does (settings file, resources, culture), on a settings file in a
+' temp folder, and opens a log through frmStorico's own conversion.
+Public Module Program
+    Public Folder As String
+    Private started As Boolean
+
+    Public Sub Start()
+        If started Then Return
+        started = True
+        Folder = Path.Combine(Path.GetTempPath(), "elh-tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        GetType(frmStorico).Assembly.GetType("ELH.Main").GetMethod("InizializzaVariabili", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        CNF.NomeCompletoFileXML = Folder & "\ELH.xml"
+        CNF.ApriFile("")
+        gR = New ResourceManager("ELH.RisorseH", GetType(frmStorico).Assembly)
+        ci = Threading.Thread.CurrentThread.CurrentUICulture
+        fHIS.Show()
+        Application.DoEvents()
+    End Sub
+
+    ' Writes a log with three variables (A, A, D), one sample every 10 s.
+    Public Function WriteLog(ByVal name As String, ByVal samples As Integer, Optional ByVal header As String = "Version;2.10") As String
+        Start()
+        Dim file As String = Path.Combine(Folder, name)
+        Dim t0 As New Date(2026, 12, 15, 10, 0, 0)
+        Dim lines As New List(Of String) From {header, "Date;Time;Oven;Water;Pump", "Type;;A;A;D"}
+        For i As Integer = 0 To samples - 1
+            Dim t As Date = t0.AddSeconds(10 * i)
+            lines.Add(Format(t, Formats.f_DateShort) & ";" & Format(t, Formats.f_TimeLong) & ";" & CStr(100 + i) & ";" & CStr(i / 4) & ";" & CStr(i Mod 2))
+        Next
+        IO.File.WriteAllLines(file, lines)
+        Return file
+    End Function
+
+    ' Opens a log as mnuOpen_Click does after its dialog, then Zoom 100% draws the whole log.
+    Public Sub OpenLog(ByVal file As String)
+        Assert.True(fHIS.SourceFileCopy(file))
+        Assert.True(fHIS.FileConvert(fHIS_TempName()))
+        setGraphVars()
+        refreshGraph()
+        AggiornaLegenda()
+        fHIS.mnuZoom100.PerformClick()
+    End Sub
+
+    Public Function fHIS_TempName() As String
+        Return Path.GetTempPath & "~tmpELsrg.tmp"
+    End Function
+
+    ' Calls a private member of frmStorico, as its event wiring does.
+    Public Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+    End Function
+End Module
