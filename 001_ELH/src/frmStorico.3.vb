@@ -404,7 +404,7 @@ Partial Public Class frmStorico
 
         '... Carica il file
         If FileConvert(fileS.Name) = False Then
-            ' The progress panel is hidden only on this failure path.
+            ' FileConvert leaves the progress panel shown when it fails.
             pnlProgress.Visible = False
             msg = gR.GetString("FHIS.mnuOpen.msg04", ci)
             msg = msg.Replace("{0}", dlgOpen.FileName)
