@@ -315,8 +315,8 @@ namespace MelsaZo
 		}
 		
 		/// <summary>
-		/// Single-call upload that checks the input like step 1 and verifies the result like step
-		/// 4, holding comUsed throughout.
+		/// Single-call upload that checks the input like step 1, writes the program and verifies the
+		/// result like step 4, holding comUsed throughout.
 		/// </summary>
 		public Driver.strctr_K1PWriteProgram_FeedBack __________K1P_WriteProgram(int programNumber, Driver.strctr_Program_K1P program, bool jumpCode = false)
 		{
@@ -432,6 +432,10 @@ namespace MelsaZo
 										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
 										break;
 									}
+								}
+								if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE && !this.__K1P_WriteProgram(this.InstParams[1].Address, programNumber, program))
+								{
+									k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
 								}
 								if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 								{
@@ -621,7 +625,7 @@ namespace MelsaZo
 			}
 			else
 			{
-				this.K1Pprograms.areRealData = false;
+				this.K1PbaseLimits.areRealData = false;
 			}
 			this.comUsed = false;
 			return this.K1PbaseLimits;

@@ -1836,8 +1836,6 @@ namespace MelsaZo
 			}
 			else if (Operators.CompareString(parameterId, "TIMER_V", false) == 0)
 			{
-				// Range is checked on the decoded value before it is divided again by 10^decimals
-				// below.
 				if (value < 0f | value > 10000f)
 				{
 					this.InstParams[arrayIndex].Timer_Value = 0f;
@@ -1846,7 +1844,7 @@ namespace MelsaZo
 				}
 				else
 				{
-					this.InstParams[arrayIndex].Timer_Value = (float)(value / Math.Pow(10.0, (double)decimals));
+					this.InstParams[arrayIndex].Timer_Value = value;
 					this.InstParams[arrayIndex].Timer_Value_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Timer_Value)) / 60L).ToString() + "." + Strings.Format(this.InstParams[arrayIndex].Timer_Value % 60f, "00");
 					this.InstParams[arrayIndex].Timer_Value_ReadString = false;
 				}
