@@ -1,10 +1,7 @@
 ' Stand-in for the third-party trend chart control, written from its callers so that ELH
 ' (001_ELH) builds and runs here. A plain drawing, not a rebuild of the control.
 ' The items of the chart: tracks, their scales, time bands and the plotted variables.
-Imports System.Collections.Generic
 Imports System.ComponentModel
-Imports System.Drawing
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' A horizontal strip of the plot area, from StartPos to StopPos (fractions of its height,

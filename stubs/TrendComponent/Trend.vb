@@ -2,9 +2,6 @@
 ' (001_ELH) builds and runs here. A plain drawing, not a rebuild of the control.
 ' The chart: it keeps the points of its variables and draws its tracks, bands, lines, labels
 ' and the data cursor, which the left mouse button drags over the plot area.
-Imports System.Collections.Generic
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Public Class Trend
     Inherits Control
