@@ -345,8 +345,8 @@ Module Main
         ' Imposta nome, colore e spessore delle Variabili utilizzate
         For varNr = 0 To Variabile.Length - 1
             If Variabile(varNr).Used Then
-                ' dataReaded.varName must have an entry for every used index.
-                setVar(varNr, dataReaded.varName(varNr))
+                ' Index is the variable's position in the log, so the slot gets its name from there.
+                setVar(varNr, dataReaded.varName(Variabile(varNr).Index))
             End If
         Next
 

@@ -12,7 +12,7 @@ Public Class frmBand
     Public openFlag As Boolean = True
     Dim Values(,) As Double
     Dim Times(1) As Double
-    Const ONE_SECOND As Double = 1 / (24 * 60)
+    Const ONE_SECOND As Double = 1 / (24 * 60 * 60)
 
     Private Sub frmBand_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' While openFlag is True, any activation passes focus straight back to fHIS, so this
@@ -137,28 +137,28 @@ Public Class frmBand
                     Values(0, t) = fHIS.grG1.cstCursorValue(t)
                 Next
                 Times(0) = xValue
-                lblStartBand.Text = Format(Values(0, cbParameters.SelectedIndex), historicLimits.graphFormatY)
+                lblStartBand.Text = Format(Values(0, SelectedColumn()), historicLimits.graphFormatY)
                 lblStartTime.Text = Format(Date.FromOADate(xValue), fHIS.grG1.XLabelFormat)
             Case BandLimits.stopBand ' stop band
                 For t As Integer = 0 To fHIS.grG1.Vars.Count - 1
                     Values(1, t) = fHIS.grG1.cstCursorValue(t)
                 Next
                 Times(1) = xValue
-                lblStopBand.Text = Format(Values(1, cbParameters.SelectedIndex), historicLimits.graphFormatY)
+                lblStopBand.Text = Format(Values(1, SelectedColumn()), historicLimits.graphFormatY)
                 lblStopTime.Text = Format(Date.FromOADate(xValue), fHIS.grG1.XLabelFormat)
             ' Changing the selection only redisplays values already stored in Values. The times
             ' and time labels stay as they are.
             Case BandLimits.noLimits
-                lblStartBand.Text = Format(Values(0, cbParameters.SelectedIndex), historicLimits.graphFormatY)
-                lblStopBand.Text = Format(Values(1, cbParameters.SelectedIndex), historicLimits.graphFormatY)
+                lblStartBand.Text = Format(Values(0, SelectedColumn()), historicLimits.graphFormatY)
+                lblStopBand.Text = Format(Values(1, SelectedColumn()), historicLimits.graphFormatY)
         End Select
 
         'aggiorno la differenza
         Try
             Dim tempData As Double
             Dim diffTime As Double = 0
-            lblDifference.Text = Format(Values(1, cbParameters.SelectedIndex) - Values(0, cbParameters.SelectedIndex), historicLimits.graphFormatY)
-            tempData = Values(1, cbParameters.SelectedIndex) - Values(0, cbParameters.SelectedIndex)
+            lblDifference.Text = Format(Values(1, SelectedColumn()) - Values(0, SelectedColumn()), historicLimits.graphFormatY)
+            tempData = Values(1, SelectedColumn()) - Values(0, SelectedColumn())
             ' A "---" time means that cursor was never captured since the last reset. Both the
             ' time difference and the gradient then show "---", and no division by zero happens.
             If lblStartTime.Text = "---" Or lblStopTime.Text = "---" Then
@@ -187,6 +187,19 @@ Public Class frmBand
         End Try
 
     End Sub
+
+    ' The combo leaves out the discrete variables, so its index is counted over the others to
+    ' find the column of Values.
+    Private Function SelectedColumn() As Integer
+        Dim col As Integer = -1
+        For i As Integer = 0 To cbParameters.SelectedIndex
+            col += 1
+            Do While Main.Variabile(col).Type = Main.VariableType.Discrete
+                col += 1
+            Loop
+        Next
+        Return col
+    End Function
 
     Private Sub cbParameters_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbParameters.SelectedIndexChanged
         DataUpdating(BandLimits.noLimits)

@@ -107,6 +107,9 @@ Partial Public Class frmStorico
         Dim ver As Integer
         Dim pData As DateTime
         Dim pValues() As Single
+        ' dataReaded and fileTmp change only once the whole file has been read
+        Dim dr As data_readed
+        Dim fileNew As String = fileTmp & ".new"
 
         Try
             lines = File.ReadAllLines(fileName)
@@ -120,16 +123,16 @@ Partial Public Class frmStorico
             If ver > fileS.Ver Then Return False
 
             fields = lines(1).Split(fileS.Separator)
-            dataReaded.varsCount = fields.Length - 2
-            If dataReaded.varsCount < 1 Then Return False
-            ReDim dataReaded.varName(dataReaded.varsCount - 1)
-            Array.Copy(fields, 2, dataReaded.varName, 0, dataReaded.varsCount)
+            dr.varsCount = fields.Length - 2
+            If dr.varsCount < 1 Then Return False
+            ReDim dr.varName(dr.varsCount - 1)
+            Array.Copy(fields, 2, dr.varName, 0, dr.varsCount)
 
             fields = lines(2).Split(fileS.Separator)
-            If fields.Length <> dataReaded.varsCount + 2 Then Return False
-            dataReaded.varType = String.Join(String.Empty, fields, 2, dataReaded.varsCount)
-            If dataReaded.varType.Trim("ADLB".ToCharArray).Length > 0 Or dataReaded.varType.Length <> dataReaded.varsCount Then Return False
-            fileS.VarType = dataReaded.varType
+            If fields.Length <> dr.varsCount + 2 Then Return False
+            dr.varType = String.Join(String.Empty, fields, 2, dr.varsCount)
+            If dr.varType.Trim("ADLB".ToCharArray).Length > 0 Or dr.varType.Length <> dr.varsCount Then Return False
+            fileS.VarType = dr.varType
         Catch ex As Exception
             Return False
         End Try
@@ -140,30 +143,30 @@ Partial Public Class frmStorico
         pbProgress.Maximum = lines.Length - 3
         pbProgress.Value = 0
 
-        If File.Exists(fileTmp) Then Kill(fileTmp)
+        If File.Exists(fileNew) Then Kill(fileNew)
         fileNumber = FreeFile()
-        FileOpen(fileNumber, fileTmp, OpenMode.Binary, OpenAccess.Write)
-        pValues = New Single(dataReaded.varsCount - 1) {}
-        dataReaded.dateCount = 0
+        FileOpen(fileNumber, fileNew, OpenMode.Binary, OpenAccess.Write)
+        pValues = New Single(dr.varsCount - 1) {}
+        dr.dateCount = 0
         Try
             For i = 3 To lines.Length - 1
                 If lines(i).Trim = String.Empty Then Continue For
                 fields = lines(i).Split(fileS.Separator)
-                If fields.Length <> dataReaded.varsCount + 2 Then Return False
+                If fields.Length <> dr.varsCount + 2 Then Return False
                 pData = CDate(fields(0) & " " & fields(1))
-                For j = 0 To dataReaded.varsCount - 1
+                For j = 0 To dr.varsCount - 1
                     pValues(j) = CSng(fields(j + 2))
                 Next
-                If dataReaded.dateCount = 0 Then
-                    dataReaded.dateFirst = pData
-                ElseIf dataReaded.dateCount = 1 Then
-                    dataReaded.dateStep = pData.ToOADate - dataReaded.dateFirst.ToOADate
-                    If dataReaded.dateStep <= 0 Then Return False
+                If dr.dateCount = 0 Then
+                    dr.dateFirst = pData
+                ElseIf dr.dateCount = 1 Then
+                    dr.dateStep = pData.ToOADate - dr.dateFirst.ToOADate
+                    If dr.dateStep <= 0 Then Return False
                 End If
-                dataReaded.dateLast = pData
+                dr.dateLast = pData
                 FilePut(fileNumber, pData)
                 FilePut(fileNumber, pValues)
-                dataReaded.dateCount += 1
+                dr.dateCount += 1
 
                 pbProgress.Value = i - 3
                 If i Mod 100 = 0 Then
@@ -176,17 +179,24 @@ Partial Public Class frmStorico
         Finally
             FileClose(fileNumber)
         End Try
-        If dataReaded.dateCount < 2 Then Return False
+        If dr.dateCount < 2 Then Return False
+        ' Un file con le stesse variabili del precedente tiene la scelta fatta
+        Dim keep As Boolean = dataReaded.varName IsNot Nothing AndAlso String.Join(fileS.Separator, dataReaded.varName) = String.Join(fileS.Separator, dr.varName)
+        If File.Exists(fileTmp) Then Kill(fileTmp)
+        File.Move(fileNew, fileTmp)
+        dataReaded = dr
 
-        ' Le prime dodici variabili vengono visualizzate
-        For i = 0 To Variabile.Length - 1
-            Variabile(i).Used = i < NUMERO_VARIABILI_TREND And i < dataReaded.varsCount
-            If Variabile(i).Used Then
-                Variabile(i).Index = i
-                Variabile(i).Name = dataReaded.varName(i)
-                Variabile(i).Type = CType("ADLB".IndexOf(dataReaded.varType.Chars(i)), VariableType)
-            End If
-        Next
+        ' Altrimenti vengono visualizzate le prime dodici variabili
+        If Not keep Then
+            For i = 0 To Variabile.Length - 1
+                Variabile(i).Used = i < NUMERO_VARIABILI_TREND And i < dr.varsCount
+                If Variabile(i).Used Then
+                    Variabile(i).Index = i
+                    Variabile(i).Name = dr.varName(i)
+                    Variabile(i).Type = CType("ADLB".IndexOf(dr.varType.Chars(i)), VariableType)
+                End If
+            Next
+        End If
 
         selectedVar = -1
         pnlProgress.Visible = False

@@ -57,7 +57,7 @@ Public Class OpenLogTests
     <InlineData("", 20, "time going back")>
     <InlineData("", 0, "missing file")>
     Public Sub FileConvertRefusesWhatItCannotRead(ByVal header As String, ByVal samples As Integer, ByVal fault As String)
-        Start()
+        OpenLog(WriteLog("good.csv", 7))
         Dim file As String = WriteLog("bad.csv", samples, If(header = "", "Version;2.10", header))
         Dim lines As List(Of String) = IO.File.ReadAllLines(file).ToList()
         Select Case fault
@@ -69,6 +69,10 @@ Public Class OpenLogTests
         End Select
         If IO.File.Exists(file) Then IO.File.WriteAllLines(file, lines)
         Assert.False(fHIS.FileConvert(file), fault)
+        ' The log already open stays as it was
+        Assert.Equal(7, dataReaded.dateCount)
+        fHIS.DisplayStatistic(0)
+        Assert.Equal("106", fHIS.lblMax.Text)
     End Sub
 
     <Fact> Public Sub LegendAndStatisticsPanelsAreKeptInTheSettings()

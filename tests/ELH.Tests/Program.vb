@@ -55,4 +55,31 @@ Public Module Program
     Public Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
     End Function
+
+    ' Reads a private field, e.g. frmStorico's fBAND.
+    Public Function GetPrivate(ByVal target As Object, ByVal name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
+    End Function
+
+    ' Runs act on the first shown form of type T from a timer of the UI thread, so that a modal
+    ' dialog opened next can be driven as a user would. The form is closed afterwards if act
+    ' left it open. Disposing the timer returned gives up waiting.
+    Public Function WhenShown(Of T As Form)(ByVal act As Action(Of T)) As System.Windows.Forms.Timer
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                For Each f As Form In Application.OpenForms
+                                    If TypeOf f Is T AndAlso f.Visible Then
+                                        tm.Stop()
+                                        Try
+                                            act(DirectCast(f, T))
+                                        Catch ex As Exception
+                                        End Try
+                                        If f.Visible Then f.Close()
+                                        Return
+                                    End If
+                                Next
+                            End Sub
+        tm.Start()
+        Return tm
+    End Function
 End Module
