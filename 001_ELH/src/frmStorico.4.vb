@@ -38,6 +38,10 @@ Partial Public Class frmStorico
 
         'creazione dei font
         On Error GoTo err
+        ' The same page in points scaled by 0.72 from hundredths of an inch: libgdiplus drops text
+        ' drawn beyond the page size in points when the unit is hundredths of an inch.
+        pd_ev.Graphics.PageUnit = GraphicsUnit.Point
+        pd_ev.Graphics.ScaleTransform(0.72F, 0.72F)
         fontTitle = New Font("Arial", 24, FontStyle.Regular)
 
 
