@@ -110,6 +110,7 @@ Partial Public Class frmStorico
         ' dataReaded and fileTmp change only once the whole file has been read
         Dim dr As data_readed
         Dim fileNew As String = fileTmp & ".new"
+        Dim done As Boolean
 
         Try
             lines = File.ReadAllLines(fileName)
@@ -174,12 +175,14 @@ Partial Public Class frmStorico
                     pnlProgress.Refresh()
                 End If
             Next
+            If dr.dateCount < 2 Then Return False
+            done = True
         Catch ex As Exception
             Return False
         Finally
             FileClose(fileNumber)
+            If Not done Then File.Delete(fileNew)
         End Try
-        If dr.dateCount < 2 Then Return False
         ' Un file con le stesse variabili del precedente tiene la scelta fatta
         Dim keep As Boolean = dataReaded.varName IsNot Nothing AndAlso String.Join(fileS.Separator, dataReaded.varName) = String.Join(fileS.Separator, dr.varName)
         If File.Exists(fileTmp) Then Kill(fileTmp)

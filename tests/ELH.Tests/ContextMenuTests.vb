@@ -22,13 +22,6 @@ Public Class ContextMenuTests
         fHIS.selectedVar = -1
     End Sub
 
-    ' Moves the chart's cursor to a sample, as a drag over the chart does.
-    Private Sub MoveCursor(ByVal sample As Integer)
-        Dim x As Double = dataReaded.dateFirst.AddSeconds(10 * sample).ToOADate
-        fHIS.grG1.DataCursorX = x
-        CallPrivate(fHIS, "grG1_cstDataCursorChanged", x)
-    End Sub
-
     <Fact> Public Sub AddShowsTheChosenVariablesInTheirStylesAlsoAfterReopening()
         Dim file As String = WriteLog("add.csv", 30)
         OpenLog(file)

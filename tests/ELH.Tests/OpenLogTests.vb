@@ -69,6 +69,7 @@ Public Class OpenLogTests
         End Select
         If IO.File.Exists(file) Then IO.File.WriteAllLines(file, lines)
         Assert.False(fHIS.FileConvert(file), fault)
+        Assert.False(IO.File.Exists(Path.GetTempPath & "~tmpELdata.tmp.new"), fault)
         ' The log already open stays as it was
         Assert.Equal(7, dataReaded.dateCount)
         fHIS.DisplayStatistic(0)
@@ -103,5 +104,81 @@ Public Class OpenLogTests
         CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtYMax, EventArgs.Empty)
         CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtYMax, EventArgs.Empty)
         Assert.Equal(500.0, fHIS.g01trk01scale01.DisplayMax)
+    End Sub
+
+    <Fact> Public Sub TheDataCursorShowsTheValuesAtItsTime()
+        OpenLog(WriteLog("cursor.csv", 20))
+        MoveCursor(7)
+        Dim t As Date = dataReaded.dateFirst.AddSeconds(70)
+        Assert.Equal(gR.GetString("FTRD.strTime", ci) & " " & Format(t, Formats.f_DateShort & " " & Formats.f_TimeLong) & vbLf &
+                     Format(107, historicLimits.graphFormatY) & " = Oven" & vbLf &
+                     Format(1.75, historicLimits.graphFormatY) & " = Water" & vbLf & "ON = Pump", fHIS.grG1.DataCursorWindowtext)
+        MoveCursor(6)
+        Assert.EndsWith(vbLf & "OFF = Pump", fHIS.grG1.DataCursorWindowtext)
+    End Sub
+
+    <Fact> Public Sub ScrollingLoadsTheIntervalOfTheScrollBar()
+        OpenLog(WriteLog("scroll.csv", 40))
+        Dim at As Func(Of Integer, Double) = Function(n) dataReaded.dateFirst.AddSeconds(10 * n).ToOADate
+        ' Of each pair of LostFocus calls one acts
+        fHIS.txtXMin.Text = Format(Date.FromOADate(at(30)), Formats.f_DateShort & " " & Formats.f_TimeLong)
+        CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtXMin, EventArgs.Empty)
+        CallPrivate(fHIS, "txtMaxMin_LostFocus", fHIS.txtXMin, EventArgs.Empty)
+        Assert.Equal(at(30), fHIS.grG1.XDisplayMin, 9)
+
+        Dim bar As HScrollBar = CType(fHIS.pnlGraph.Controls("sbTime"), HScrollBar)
+        bar.Value = 10
+        CallPrivate(fHIS, "sbTime_Scroll", bar, New ScrollEventArgs(ScrollEventType.EndScroll, 10))
+        Assert.Equal(at(10), fHIS.grG1.XDisplayMin, 9)
+        Assert.Equal(at(19), fHIS.grG1.XDisplayMax, 9)
+        Assert.Equal(110.0, fHIS.grG1.Vars(0).StatMin)
+        Assert.Equal(119.0, fHIS.grG1.Vars(0).StatMax)
+    End Sub
+
+    <Fact> Public Sub PrintingDrawsTheTitleTheChartAndTheLegendOnOnePage()
+        OpenLog(WriteLog("print.csv", 20))
+        ' Landscape A4 at 72 dots per inch, as the PDF printer's page
+        Using page As New Drawing.Bitmap(842, 595)
+            page.SetResolution(72, 72)
+            Using g As Drawing.Graphics = Drawing.Graphics.FromImage(page)
+                g.Clear(Drawing.Color.White)
+                Dim e As New Drawing.Printing.PrintPageEventArgs(g, New Drawing.Rectangle(0, 0, 1169, 827), New Drawing.Rectangle(0, 0, 1169, 827), Nothing)
+                e.HasMorePages = True
+                CallPrivate(fHIS, "pd_PrintPage", fHIS, e)
+                Assert.False(e.HasMorePages)
+                Assert.False(e.Cancel)
+            End Using
+            Dim inked = Function(x0 As Integer, y0 As Integer, w As Integer, h As Integer)
+                            For x As Integer = x0 To x0 + w - 1
+                                For y As Integer = y0 To y0 + h - 1
+                                    If page.GetPixel(x, y).ToArgb <> Drawing.Color.White.ToArgb Then Return True
+                                Next
+                            Next
+                            Return False
+                        End Function
+            Assert.True(inked(300, 25, 250, 30), "title")
+            Assert.True(inked(80, 250, 560, 130), "chart")
+            Assert.True(inked(720, 305, 40, 45), "legend names")
+        End Using
+    End Sub
+
+    <Fact> Public Sub ExitAsksFirstThenClearsTheOpenFlagAndTheTempFiles()
+        OpenLog(WriteLog("exit.csv", 20))
+        For Each answer As String In {"No", "Yes"}
+            WhenShown(Of Form)(Sub(box)
+                                   For Each c As Control In box.Controls
+                                       If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = answer Then CType(c, Button).PerformClick()
+                                   Next
+                               End Sub)
+            fHIS.Close()
+            Assert.Equal(answer = "Yes", fHIS.IsDisposed)
+            Assert.Equal(answer = "No", IO.File.Exists(fHIS_TempName()))
+            CNF.ApriFile("")
+            Assert.Equal(CStr(answer = "No"), CNF.LeggiNodo("Generale", "EasyLogHis_Open", ""))
+        Next
+        Assert.False(IO.File.Exists(Path.GetTempPath & "~tmpELdata.tmp"))
+        ' A new window for the other tests, as Main starts it
+        fHIS = New frmStorico
+        fHIS.Show()
     End Sub
 End Class

@@ -51,6 +51,13 @@ Public Module Program
         Return Path.GetTempPath & "~tmpELsrg.tmp"
     End Function
 
+    ' Moves the chart's cursor to a sample, as a drag over the chart does.
+    Public Sub MoveCursor(ByVal sample As Integer)
+        Dim x As Double = dataReaded.dateFirst.AddSeconds(10 * sample).ToOADate
+        fHIS.grG1.DataCursorX = x
+        CallPrivate(fHIS, "grG1_cstDataCursorChanged", x)
+    End Sub
+
     ' Calls a private member of frmStorico, as its event wiring does.
     Public Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
@@ -68,7 +75,7 @@ Public Module Program
         Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
         AddHandler tm.Tick, Sub()
                                 For Each f As Form In Application.OpenForms
-                                    If TypeOf f Is T AndAlso f.Visible Then
+                                    If TypeOf f Is T AndAlso f.Visible AndAlso f IsNot fHIS Then
                                         tm.Stop()
                                         Try
                                             act(DirectCast(f, T))
