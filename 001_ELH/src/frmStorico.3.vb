@@ -428,7 +428,12 @@ Partial Public Class frmStorico
         pnlMedie.Visible = mnuStoricoData.Checked
 
         '... Resetto le medie
-        CancellaStatistiche()
+        lblAvrg.Text = String.Empty
+        lblAvrgVisible.Text = String.Empty
+        lblMax.Text = String.Empty
+        lblMaxVisible.Text = String.Empty
+        lblMin.Text = String.Empty
+        lblMinVisible.Text = String.Empty
 
         '... Cerco il massimo ed il minimo con i quali calibro il grafico
         Dim Smax, Smin, diff As Double
