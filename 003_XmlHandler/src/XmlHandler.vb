@@ -146,13 +146,9 @@ Public Class XmlHandler
 			Else
 				'se esiste lo legge
 				Dim Element As XmlNode = Configuration.SelectSingleNode(NodoXmlAppConfig & "[@key=""" & Chiave & """]")
-				' The value is cut from the serialized element text. Inizio + 7 skips the
-				' characters of value=" to reach the first character of the value. Example: in
-				' <add key="a" value="b" />, Inizio points at v, and the text up to the next quote
-				' is b. Entities such as &amp; come back still escaped.
-				Dim Inizio As Integer = Element.OuterXml.IndexOf("value=")
-				Dim Fine As Integer = Element.OuterXml.IndexOf(""""c, Inizio + 7)
-				Return Element.OuterXml.Substring(Inizio + 7, Fine - (Inizio + 7))
+				' The value attribute comes back unescaped. Without one, Attributes("value") is
+				' Nothing, so the call throws and the Catch returns the default.
+				Return Element.Attributes("value").Value
 			End If
 		Catch ex As Exception
 			Return Valore
@@ -289,13 +285,12 @@ Oops:
 			Dim Result As String
 
 			VersionPart = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileMajorPart
-			' The minor and build parts are joined with no separator between them. For example,
-			' 1.2.3 yields "1.23".
+			' For example, 1.2.3 yields "1.2.3".
 			Result = VersionPart.ToString & "."
 			VersionPart = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileMinorPart
 			Result = Result & VersionPart.ToString
 			VersionPart = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileBuildPart
-			Result = Result & VersionPart.ToString
+			Result = Result & "." & VersionPart.ToString
 			Return Result
 		End Get
 	End Property

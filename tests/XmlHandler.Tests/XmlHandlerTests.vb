@@ -95,14 +95,16 @@ Public Class XmlHandlerTests
         Assert.True(x.AppConfig_ScriviNodo("a", "1"))
         Assert.True(x.AppConfig_ScriviNodo("b", "2"))
         Assert.True(x.AppConfig_ScriviNodo("a", "3"))
+        Assert.True(x.AppConfig_ScriviNodo("c", "x & <""y"">"))
         x.SalvaFile()
 
         Dim y = Apri("app.config", "configuration")
         Dim adds = y.DocumentoXML.SelectNodes("configuration/appSettings/add")
-        Assert.Equal(2, adds.Count)
+        Assert.Equal(3, adds.Count)
         Assert.Equal("a", adds(0).Attributes("key").Value)
         Assert.Equal("3", y.AppConfig_LeggiNodo("a", "?"))
         Assert.Equal("2", y.AppConfig_LeggiNodo("b", "?"))
+        Assert.Equal("x & <""y"">", y.AppConfig_LeggiNodo("c", "?"))
 
         Assert.True(y.AppConfig_CancellaNodo("a"))
         Assert.Equal("?", y.AppConfig_LeggiNodo("a", "?"))
@@ -132,6 +134,6 @@ Public Class XmlHandlerTests
     <Fact>
     Public Sub Dll_Version_IsMajorDotMinorBuild()
         Dim fv = FileVersionInfo.GetVersionInfo(GetType(XmlHandler.XmlHandler).Assembly.Location)
-        Assert.Equal(fv.FileMajorPart & "." & fv.FileMinorPart & fv.FileBuildPart, New XmlHandler.XmlHandler().Dll_Version)
+        Assert.Equal(fv.FileMajorPart & "." & fv.FileMinorPart & "." & fv.FileBuildPart, New XmlHandler.XmlHandler().Dll_Version)
     End Sub
 End Class
