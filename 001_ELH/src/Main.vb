@@ -439,15 +439,15 @@ Module Main
         Dim bDiscretePresent As Boolean = False
         Dim bTracksToAdd As Byte
 
-        ' Verifica se almeno una Variabile utilizzata e' Discreta
+        ' Verifica se almeno una Variabile utilizzata va sulla traccia 1 (Discreta, Logica o Barra)
         For varNr As Integer = 0 To Variabile.Length - 1
-            If Variabile(varNr).Used And Variabile(varNr).Type = VariableType.Discrete Then
+            If Variabile(varNr).Used And Variabile(varNr).Type <> VariableType.Analog Then
                 bDiscretePresent = True
                 Exit For
             End If
         Next
-        ' A single track means the on/off band is absent. With a discrete variable and one track
-        ' the band is added. With no discrete variable and more than one track, track 1 is
+        ' A single track means the on/off band is absent. With a discrete, logic or bar variable
+        ' and one track the band is added. With none of them and more than one track, track 1 is
         ' removed. The other two cases leave the tracks as they are.
         If fHIS.grG1.Tracks.Count = 1 Then
             If bDiscretePresent Then

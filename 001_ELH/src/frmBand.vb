@@ -115,7 +115,8 @@ Public Class frmBand
             If Main.Variabile(11).Type <> Main.VariableType.Discrete Then cbParameters.Items.Add(fHIS.lblLeg11.Text)
         End If
 
-        cbParameters.SelectedIndex = 0
+        ' With only discrete variables the combo stays empty and no value is shown.
+        If cbParameters.Items.Count > 0 Then cbParameters.SelectedIndex = 0
     End Sub
 
     ''' <summary>
@@ -137,14 +138,14 @@ Public Class frmBand
                     Values(0, t) = fHIS.grG1.cstCursorValue(t)
                 Next
                 Times(0) = xValue
-                lblStartBand.Text = Format(Values(0, SelectedColumn()), historicLimits.graphFormatY)
+                If cbParameters.SelectedIndex >= 0 Then lblStartBand.Text = Format(Values(0, SelectedColumn()), historicLimits.graphFormatY)
                 lblStartTime.Text = Format(Date.FromOADate(xValue), fHIS.grG1.XLabelFormat)
             Case BandLimits.stopBand ' stop band
                 For t As Integer = 0 To fHIS.grG1.Vars.Count - 1
                     Values(1, t) = fHIS.grG1.cstCursorValue(t)
                 Next
                 Times(1) = xValue
-                lblStopBand.Text = Format(Values(1, SelectedColumn()), historicLimits.graphFormatY)
+                If cbParameters.SelectedIndex >= 0 Then lblStopBand.Text = Format(Values(1, SelectedColumn()), historicLimits.graphFormatY)
                 lblStopTime.Text = Format(Date.FromOADate(xValue), fHIS.grG1.XLabelFormat)
             ' Changing the selection only redisplays values already stored in Values. The times
             ' and time labels stay as they are.

@@ -33,8 +33,7 @@ Public Class frmGraphSetting
     End Sub
 
     Private Sub btOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btOk.Click
-        ' graphMaxY and graphMinY, the cross-checks used while editing, take the visible limits
-        ' only here.
+        ' graphMaxY and graphMinY take the visible limits only here.
         graphLimits.graphMaxY = graphLimits.graphMaxVisY
         graphLimits.graphMinY = graphLimits.graphMinVisY
         ' historicLimits is written only here, so Cancel leaves it as it was.
@@ -74,14 +73,14 @@ Public Class frmGraphSetting
             Select Case sender.name
                 Case "txtMaxY"
                     'se maggiore minVis mette in maxVis
-                    If CDbl(txtMaxY.Text) >= graphLimits.graphMinY Then graphLimits.graphMaxVisY = CDbl(txtMaxY.Text)
+                    If CDbl(txtMaxY.Text) >= graphLimits.graphMinVisY Then graphLimits.graphMaxVisY = CDbl(txtMaxY.Text)
                     ' This runs after the acceptance test, so an accepted value above max is still
                     ' cut to max.
                     If CDbl(txtMaxY.Text) > max Then graphLimits.graphMaxVisY = max
                     txtMaxY.Text = Format(graphLimits.graphMaxVisY, graphLimits.graphFormatY)
                 Case "txtMinY"
                     'se minore maxVis mette in minVis
-                    If CDbl(sender.Text) <= graphLimits.graphMaxY Then graphLimits.graphMinVisY = CDbl(sender.Text)
+                    If CDbl(sender.Text) <= graphLimits.graphMaxVisY Then graphLimits.graphMinVisY = CDbl(sender.Text)
                     If CDbl(sender.Text) < min Then graphLimits.graphMinVisY = min
                     sender.Text = Format(graphLimits.graphMinVisY, graphLimits.graphFormatY)
                 Case "cbFormatY"

@@ -181,8 +181,7 @@ Partial Public Class frmStorico
             Case "0.000" : maxminHard = 9.999 : minmaxHard = -1.999
         End Select
 
-        ' With these seeds the computed maximum is never below 0 and the minimum never above 1000,
-        ' whatever the variables hold.
+        ' The first variable replaces these seeds, so they stand only with no variables.
         Smax = 0.0
         Smin = 1000.0
 
@@ -203,8 +202,8 @@ Partial Public Class frmStorico
 
         '... Cerca i minimi massimi
         For ct = 0 To grG1.Vars.Count - 1
-            If Smax < grG1.Vars(ct).StatMax Then Smax = grG1.Vars(ct).StatMax
-            If Smin > grG1.Vars(ct).StatMin Then Smin = grG1.Vars(ct).StatMin
+            If ct = 0 OrElse Smax < grG1.Vars(ct).StatMax Then Smax = grG1.Vars(ct).StatMax
+            If ct = 0 OrElse Smin > grG1.Vars(ct).StatMin Then Smin = grG1.Vars(ct).StatMin
         Next
 
         '... Prepara il grafico automatico
@@ -271,12 +270,12 @@ Partial Public Class frmStorico
         Dim mrg As New Printing.Margins(39, 39, 39, 39)
 
         With dlgPrint
-            .AllowPrintToFile = False
-            .AllowSelection = False
-            .AllowSomePages = False
             ' Reset restores the dialog defaults, so an option meant to hold must be assigned
             ' after this call, not before it.
             .Reset()
+            .AllowPrintToFile = False
+            .AllowSelection = False
+            .AllowSomePages = False
             .ShowHelp = False
             .Document = pd
         End With
@@ -314,6 +313,7 @@ Partial Public Class frmStorico
             End With
         Catch ex As Exception
             'Il formato risulta non valido per la stampante selezionata.
+            MessageBox.Show(ex.Message, gR.GetString("GEN.Errore", ci), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
@@ -459,14 +459,14 @@ Partial Public Class frmStorico
         sbTime.LargeChange = dataReaded.dateCount
 
         For ind = 0 To grG1.Vars.Count - 1
-            If Smax < grG1.Vars(ind).StatMax Then Smax = grG1.Vars(ind).StatMax
-            If Smin > grG1.Vars(ind).StatMin Then Smin = grG1.Vars(ind).StatMin
+            If ind = 0 OrElse Smax < grG1.Vars(ind).StatMax Then Smax = grG1.Vars(ind).StatMax
+            If ind = 0 OrElse Smin > grG1.Vars(ind).StatMin Then Smin = grG1.Vars(ind).StatMin
         Next
 
         '... Prepara il grafico automatico
-        If Smax = 0 And Smin = 0 Then
-            Smax = 1
-            Smin = -1
+        If Smax = Smin Then
+            Smax = Smax + 1
+            Smin = Smin - 1
         Else
             diff = (Smax - Smin) * (10 / 100)
             Smax = Smax + diff

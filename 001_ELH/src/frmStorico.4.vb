@@ -62,6 +62,7 @@ Partial Public Class frmStorico
         legendTop = margins + textSize.Height 'The room left for margins and Title
 
         'ora trovo la larghezza maggiore fra tutte le leggende
+        fontTitle.Dispose()
         fontTitle = New Font("Arial", 12, FontStyle.Regular)
         legendWidth = 0
         ' Only the first twelve variables get a legend entry, and any beyond lblLeg11 are left out
@@ -300,7 +301,7 @@ Partial Public Class frmStorico
         ' 300 and the image is centred vertically. Otherwise the width is reduced instead.
         If (grG1.Width / grG1.Height) > (graphWidth / graphHeight) Then
             graphHeight = graphHeight * ((graphWidth / graphHeight)) / ((grG1.Width * 1# / grG1.Height))
-            graphY = graphY + (baseLineX - graphHeight) / 2
+            graphY = graphY + (margins + baseLineX - graphY - graphHeight) / 2
         Else
             graphWidth = graphWidth / ((graphWidth / graphHeight) * 1#) * (grG1.Width * 1# / grG1.Height)
         End If
@@ -320,6 +321,8 @@ Partial Public Class frmStorico
         grG1.Refresh()
 
 
+        fontTitle.Dispose()
+        pen.Dispose()
         ' The whole report always fits on one page.
         pd_ev.HasMorePages = False
         Exit Sub
@@ -462,7 +465,7 @@ err:
                     ' extreme goes at the group's first date.
                     For j = 0 To Variabile.Length - 1
                         If Variabile(j).Used Then
-                            If Not pValuesInt(j) Then
+                            If Not pValuesInt(Variabile(j).Index) Then
                                 grG1.cstAddXY(j, minIndexDate.ToOADate(), minValues(Variabile(j).Index))
                             Else
                                 grG1.cstAddXY(j, minIndexDate.ToOADate(), maxValues(Variabile(j).Index))
@@ -471,7 +474,7 @@ err:
                     Next
                     For j = 0 To Variabile.Length - 1
                         If Variabile(j).Used Then
-                            If pValuesInt(j) Then
+                            If pValuesInt(Variabile(j).Index) Then
                                 grG1.cstAddXY(j, lastIndexDate.ToOADate(), minValues(Variabile(j).Index))
                             Else
                                 grG1.cstAddXY(j, lastIndexDate.ToOADate(), maxValues(Variabile(j).Index))

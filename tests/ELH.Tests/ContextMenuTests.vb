@@ -122,6 +122,41 @@ Public Class ContextMenuTests
         Assert.Equal(format, historicLimits.graphFormatY)
     End Sub
 
+    ' The minimum and the maximum being edited are checked against each other.
+    <Fact> Public Sub GraphSettingKeepsTheMinimumBelowTheMaximum()
+        With historicLimits
+            .graphFormatY = "0"
+            .graphMaxY = 100 : .graphMaxVisY = 100
+            .graphMinY = 0 : .graphMinVisY = 0
+        End With
+        Using f As New frmGraphSetting
+            f.Show()
+            Dim enter = Sub(box As TextBox, value As String)
+                            box.Text = value
+                            CallPrivate(f, "txt_Y_LostFocus", box, EventArgs.Empty)
+                        End Sub
+            enter(f.txtMinY, "60")
+            enter(f.txtMaxY, "50")
+            Assert.Equal("100", f.txtMaxY.Text)
+            enter(f.txtMaxY, "70")
+            enter(f.txtMinY, "80")
+            Assert.Equal("60", f.txtMinY.Text)
+        End Using
+    End Sub
+
+    ' With only discrete variables the band window has no variable to list, and still follows
+    ' the cursor.
+    <Fact> Public Sub BandOpensWithOnlyDiscreteVariables()
+        OpenLog(WriteLog("band-d.csv", 20, names:="Door;Fan;Valve", types:="D;D;D"))
+        fHIS.mnuXBand.PerformClick()
+        Dim band As frmBand = CType(GetPrivate(fHIS, "fBAND"), frmBand)
+        Assert.True(band.Visible)
+        MoveCursor(3)
+        MoveCursor(8)
+        Assert.Equal(Format(dataReaded.dateFirst.AddSeconds(80), fHIS.grG1.XLabelFormat), band.lblStopTime.Text)
+        fHIS.mnuXBand.PerformClick()
+    End Sub
+
     ' Water is made discrete, so the band window's combo lists Oven and Pump.
     <Fact> Public Sub BandMeasuresBetweenTheCursorPositions()
         Dim file As String = WriteLog("band.csv", 40)
@@ -145,7 +180,7 @@ Public Class ContextMenuTests
         MoveCursor(8)
         Assert.Equal(Format(108, "0.00"), band.lblStopBand.Text)
         Assert.Equal(Format(5, "0.00"), band.lblDifference.Text)
-        Assert.Equal(Format(Date.FromOADate(50 / 86400), Formats.f_TimeLong), band.lblDifferenceTime.Text)
+        Assert.Equal(Format(dataReaded.dateFirst.AddSeconds(80), fHIS.grG1.XLabelFormat), band.lblStopTime.Text)
         Assert.Equal(Format(0.1, "0.00"), band.lblGradient.Text)
         Assert.True(fHIS.g01bi01.StartValue < fHIS.g01bi01.StopValue)
 

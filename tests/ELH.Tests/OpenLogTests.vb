@@ -25,6 +25,35 @@ Public Class OpenLogTests
         Assert.Equal("139", fHIS.lblMaxVisible.Text)
     End Sub
 
+    ' File > Open and Zoom 100% give the values a margin, also where all are one value or all
+    ' lie above 1000.
+    <Theory>
+    <InlineData(5.0, 0.0, 6.0, 4.0, 7.0, 3.0)>
+    <InlineData(2000.0, 1.0, 2021.0, 1998.0, 2021.0, 1998.0)>
+    Public Sub OpenAndZoomScaleTheYAxisToTheValues(ByVal first As Double, ByVal stepBy As Double, ByVal openMax As Double, ByVal openMin As Double, ByVal zoomMax As Double, ByVal zoomMin As Double)
+        Dim file As String = WriteLog("scale" & first & ".csv", 20, names:="T1;T2;T3", types:="A;A;A")
+        Dim lines() As String = IO.File.ReadAllLines(file)
+        For i As Integer = 3 To lines.Length - 1
+            Dim v As String = CStr(first + stepBy * (i - 3))
+            lines(i) = String.Join(";", lines(i).Split(";"c), 0, 2) & ";" & v & ";" & v & ";" & v
+        Next
+        IO.File.WriteAllLines(file, lines)
+        OpenThroughTheMenu(file)
+        Assert.Equal(openMax, fHIS.g01trk01scale01.DisplayMax)
+        Assert.Equal(openMin, fHIS.g01trk01scale01.DisplayMin)
+        fHIS.mnuZoom100.PerformClick()
+        Assert.Equal(zoomMax, fHIS.g01trk01scale01.DisplayMax)
+        Assert.Equal(zoomMin, fHIS.g01trk01scale01.DisplayMin)
+    End Sub
+
+    ' Logic and bar variables are drawn on the on/off track, which is made for them also when
+    ' no variable is discrete.
+    <Fact> Public Sub LogicVariablesGetTheOnOffTrackWithoutADiscreteOne()
+        OpenLog(WriteLog("logic.csv", 20, names:="Oven;Water;Valve", types:="A;A;L"))
+        Assert.Equal(2, fHIS.grG1.Tracks.Count)
+        Assert.Equal(1, fHIS.grG1.Vars(2).TrackID)
+    End Sub
+
     <Fact> Public Sub StatisticsOfTheShownSpanFollowTheTimeAxis()
         OpenLog(WriteLog("span.csv", 40))
         Dim first As Double = dataReaded.dateFirst.ToOADate

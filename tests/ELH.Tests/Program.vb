@@ -23,12 +23,12 @@ Public Module Program
         Application.DoEvents()
     End Sub
 
-    ' Writes a log with three variables (A, A, D), one sample every 10 s.
-    Public Function WriteLog(ByVal name As String, ByVal samples As Integer, Optional ByVal header As String = "Version;2.10") As String
+    ' Writes a log with three variables (A, A, D unless types says otherwise), one sample every 10 s.
+    Public Function WriteLog(ByVal name As String, ByVal samples As Integer, Optional ByVal header As String = "Version;2.10", Optional ByVal names As String = "Oven;Water;Pump", Optional ByVal types As String = "A;A;D") As String
         Start()
         Dim file As String = Path.Combine(Folder, name)
         Dim t0 As New Date(2026, 12, 15, 10, 0, 0)
-        Dim lines As New List(Of String) From {header, "Date;Time;Oven;Water;Pump", "Type;;A;A;D"}
+        Dim lines As New List(Of String) From {header, "Date;Time;" & names, "Type;;" & types}
         For i As Integer = 0 To samples - 1
             Dim t As Date = t0.AddSeconds(10 * i)
             lines.Add(Format(t, Formats.f_DateShort) & ";" & Format(t, Formats.f_TimeLong) & ";" & CStr(100 + i) & ";" & CStr(i / 4) & ";" & CStr(i Mod 2))
@@ -45,6 +45,19 @@ Public Module Program
         refreshGraph()
         AggiornaLegenda()
         fHIS.mnuZoom100.PerformClick()
+    End Sub
+
+    ' Opens a log through File > Open, its dialog answered as a user would.
+    Public Sub OpenThroughTheMenu(ByVal file As String)
+        WhenShown(Of Form)(Sub(f)
+                               For Each c As Control In f.Controls
+                                   If TypeOf c Is ComboBox AndAlso c.Text.StartsWith("*.") Then c.Text = file
+                               Next
+                               For Each c As Control In f.Controls
+                                   If TypeOf c Is Button AndAlso c.Text = "Open" Then CType(c, Button).PerformClick()
+                               Next
+                           End Sub)
+        fHIS.mnuOpen.PerformClick()
     End Sub
 
     Public Function fHIS_TempName() As String
