@@ -694,8 +694,11 @@ namespace MelsaZo
 				}
 				this.comUsed = false;
 			}
-			// The cached status is updated without waiting for the next poll. This also runs when
-			// the instrument is not a programmer and nothing was sent.
+			else
+			{
+				return false;
+			}
+			// The cached status is updated without waiting for the next poll.
 			switch (programStatus)
 			{
 			case Driver.enID.K1P_ProgrammerStatus.Run:

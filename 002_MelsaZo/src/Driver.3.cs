@@ -34,7 +34,7 @@ namespace MelsaZo
 		    private static extern int CreateFile([MarshalAs(UnmanagedType.LPStr)] string lpFileName, int dwDesiredAccess, int dwShareMode, int lpSecurityAttributes, int dwCreationDisposition, int dwFlagsAndAttributes, int hTemplateFile);
 		    
 		    [DllImport("kernel32.dll", EntryPoint = "EscapeCommFunction")]
-		    private static extern bool EscapeCommFunction(int hFile, long ifunc);
+		    private static extern bool EscapeCommFunction(int hFile, int ifunc);
 		    
 		    [DllImport("kernel32.dll", EntryPoint = "FormatMessage")]
 		    private static extern int FormatMessage(int dwFlags, int lpSource, int dwMessageId, int dwLanguageId, [MarshalAs(UnmanagedType.LPStr)] string lpBuffer, int nSize, int Arguments);
@@ -57,11 +57,17 @@ namespace MelsaZo
 		    [DllImport("kernel32.dll", EntryPoint = "GetOverlappedResult")]
 		    private static extern int GetOverlappedResult(int hFile, ref Driver.Rs232.OVERLAPPED lpOverlapped, ref int lpNumberOfBytesTransferred, int bWait);
 		    
+		    [DllImport("kernel32.dll", EntryPoint = "GetOverlappedResult")]
+		    private static extern int GetOverlappedResult(int hFile, IntPtr lpOverlapped, ref int lpNumberOfBytesTransferred, int bWait);
+		    
 		    [DllImport("kernel32.dll", EntryPoint = "PurgeComm")]
 		    private static extern int PurgeComm(int hFile, int dwFlags);
 		    
 		    [DllImport("kernel32.dll", EntryPoint = "ReadFile")]
 		    private static extern int ReadFile(int hFile, byte[] Buffer, int nNumberOfBytesToRead, ref int lpNumberOfBytesRead, ref Driver.Rs232.OVERLAPPED lpOverlapped);
+		    
+		    [DllImport("kernel32.dll", EntryPoint = "ReadFile")]
+		    private static extern int ReadFile(int hFile, byte[] Buffer, int nNumberOfBytesToRead, ref int lpNumberOfBytesRead, IntPtr lpOverlapped);
 		    
 		    [DllImport("kernel32.dll", EntryPoint = "SetCommTimeouts")]
 		    private static extern int SetCommTimeouts(int hFile, ref Driver.Rs232.COMMTIMEOUTS lpCommTimeouts);
@@ -83,6 +89,9 @@ namespace MelsaZo
 		    
 		    [DllImport("kernel32.dll", EntryPoint = "WriteFile")]
 		    private static extern int WriteFile(int hFile, byte[] Buffer, int nNumberOfBytesToWrite, ref int lpNumberOfBytesWritten, ref Driver.Rs232.OVERLAPPED lpOverlapped);
+		    
+		    [DllImport("kernel32.dll", EntryPoint = "WriteFile")]
+		    private static extern int WriteFile(int hFile, byte[] Buffer, int nNumberOfBytesToWrite, ref int lpNumberOfBytesWritten, IntPtr lpOverlapped);
 		    
 		    [StructLayout(LayoutKind.Sequential, Pack = 1)]
 		    private struct COMMCONFIG
@@ -242,6 +251,12 @@ namespace MelsaZo
 		    private Driver.Rs232.OVERLAPPED muOverlapped;
 		    private Driver.Rs232.OVERLAPPED muOverlappedW;
 		    private Driver.Rs232.OVERLAPPED muOverlappedE;
+		    /// <summary>
+		    /// The pending overlapped read's OVERLAPPED, in unmanaged memory, and the pin of the
+		    /// buffer it fills: the system writes into both after ReadFile returns.
+		    /// </summary>
+		    private IntPtr mpOverlapped;
+		    private GCHandle mhRxBuf;
 		    private byte[] mabtTmpTxBuf;
 		    private Thread moThreadTx;
 		    private Thread moThreadRx;
@@ -367,11 +382,11 @@ namespace MelsaZo
 		            {
 		                if (value)
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 5L);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 5);
 		                }
 		                else
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 6L);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 6);
 		                }
 		            }
 		        }
@@ -451,11 +466,11 @@ namespace MelsaZo
 		            {
 		                if (value)
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 3L);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 3);
 		                }
 		                else
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 4L);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 4);
 		                }
 		            }
 		        }
@@ -570,7 +585,8 @@ namespace MelsaZo
 		    
 		    /// <summary>
 		    /// Opens COMn without sharing, builds the DCB from the stored settings, sizes the
-		    /// queues and sets time-outs. All failures are rethrown as CIOChannelException.
+		    /// queues and sets time-outs. All failures close the port again and are rethrown as
+		    /// CIOChannelException.
 		    /// </summary>
 		    public void Open()
 		    {
@@ -619,6 +635,7 @@ namespace MelsaZo
 		            catch (Exception ex)
 		            {
 		                ProjectData.SetProjectError(ex);
+		                this.Close();
 		                throw new CIOChannelException(ex.Message, ex);
 		            }
 		            return;
@@ -651,32 +668,41 @@ namespace MelsaZo
 		    /// <summary>
 		    /// Starts an overlapped read, or continues one that is pending, and waits up to
 		    /// miTimeout ms for it. A time-out throws IOTimeoutException and leaves the read
-		    /// pending.
+		    /// pending, with its event, OVERLAPPED and buffer kept for the next call. A finished
+		    /// read leaves only the bytes read in the buffer.
 		    /// </summary>
 		    private void pHandleOverlappedRead(int Bytes2Read)
 		    {
-		        this.muOverlapped.hEvent = Driver.Rs232.CreateEvent(0, 1, 0, null);
-		        if (this.muOverlapped.hEvent == 0)
-		        {
-		            throw new ApplicationException("Error creating event for overlapped read.");
-		        }
 		        int lastError;
 		        int bytesRead = 0;
 		        if (!this.mbWaitOnRead)
 		        {
+		            this.muOverlapped.hEvent = Driver.Rs232.CreateEvent(0, 1, 0, null);
+		            if (this.muOverlapped.hEvent == 0)
+		            {
+		                throw new ApplicationException("Error creating event for overlapped read.");
+		            }
 		            this.mabtRxBuf = new byte[Bytes2Read];
-		            if (Driver.Rs232.ReadFile(this.mhRS, this.mabtRxBuf, Bytes2Read, ref bytesRead, ref this.muOverlapped) == 0)
+		            this.mhRxBuf = GCHandle.Alloc(this.mabtRxBuf, GCHandleType.Pinned);
+		            this.mpOverlapped = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Driver.Rs232.OVERLAPPED)));
+		            Marshal.StructureToPtr(this.muOverlapped, this.mpOverlapped, false);
+		            if (Driver.Rs232.ReadFile(this.mhRS, this.mabtRxBuf, Bytes2Read, ref bytesRead, this.mpOverlapped) == 0)
 		            {
 		                lastError = Driver.Rs232.GetLastError();
 		                if (lastError != ERROR_IO_PENDING)
 		                {
+		                    this.pEndOverlappedRead(0);
 		                    throw new ArgumentException("Overlapped Read Error: " + this.pErr2Text(lastError));
 		                }
 		                this.mbWaitOnRead = true;
 		            }
-		            else if (this.DataReceivedEvent != null)
+		            else
 		            {
-		                this.DataReceivedEvent(this, this.mabtRxBuf);
+		                this.pEndOverlappedRead(bytesRead);
+		                if (this.DataReceivedEvent != null)
+		                {
+		                    this.DataReceivedEvent(this, this.mabtRxBuf);
+		                }
 		            }
 		        }
 		        if (this.mbWaitOnRead)
@@ -684,15 +710,17 @@ namespace MelsaZo
 		            int waitResult = Driver.Rs232.WaitForSingleObject(this.muOverlapped.hEvent, this.miTimeout);
 		            if (waitResult == 0)
 		            {
-		                if (Driver.Rs232.GetOverlappedResult(this.mhRS, ref this.muOverlapped, ref bytesRead, 0) == 0)
+		                if (Driver.Rs232.GetOverlappedResult(this.mhRS, this.mpOverlapped, ref bytesRead, 0) == 0)
 		                {
 		                    lastError = Driver.Rs232.GetLastError();
 		                    if (lastError == ERROR_IO_INCOMPLETE)
 		                    {
 		                        throw new ApplicationException("Read operation incomplete");
 		                    }
+		                    this.pEndOverlappedRead(0);
 		                    throw new ApplicationException("Read operation error " + lastError.ToString());
 		                }
+		                this.pEndOverlappedRead(bytesRead);
 		                if (this.DataReceivedEvent != null)
 		                {
 		                    this.DataReceivedEvent(this, this.mabtRxBuf);
@@ -711,6 +739,19 @@ namespace MelsaZo
 		    }
 		    
 		    /// <summary>
+		    /// Ends the overlapped read: closes its event, frees its OVERLAPPED and the pin of its
+		    /// buffer, and cuts the buffer to the bytes read.
+		    /// </summary>
+		    private void pEndOverlappedRead(int bytesRead)
+		    {
+		        Driver.Rs232.CloseHandle(this.muOverlapped.hEvent);
+		        Marshal.FreeHGlobal(this.mpOverlapped);
+		        this.mhRxBuf.Free();
+		        this.mbWaitOnRead = false;
+		        Array.Resize(ref this.mabtRxBuf, bytesRead);
+		    }
+		    
+		    /// <summary>
 		    /// Returns true on failure: Write treats a true result as an error.
 		    /// </summary>
 		    private bool pHandleOverlappedWrite(byte[] Buffer)
@@ -721,27 +762,36 @@ namespace MelsaZo
 		            throw new ApplicationException("Error creating event for overlapped write.");
 		        }
 		        Driver.Rs232.PurgeComm(this.mhRS, 12);
-		        this.mbWaitOnRead = true;
+		        this.mbWaitOnWrite = true;
 		        bool result = false;
 		        int bytesWritten = 0;
-		        int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, ref this.muOverlappedW);
+		        // The system reads the buffer and fills the OVERLAPPED until the write ends, so both
+		        // stay fixed in memory until then.
+		        GCHandle txBuf = GCHandle.Alloc(Buffer, GCHandleType.Pinned);
+		        IntPtr overlapped = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Driver.Rs232.OVERLAPPED)));
+		        Marshal.StructureToPtr(this.muOverlappedW, overlapped, false);
+		        int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, overlapped);
 		        if (writeResult == 0)
 		        {
 		            int lastError = Driver.Rs232.GetLastError();
 		            if (lastError != ERROR_IO_PENDING)
 		            {
+		                txBuf.Free();
+		                Marshal.FreeHGlobal(overlapped);
+		                Driver.Rs232.CloseHandle(this.muOverlappedW.hEvent);
+		                this.mbWaitOnWrite = false;
 		                throw new ArgumentException("Overlapped Read Error: " + this.pErr2Text(lastError));
 		            }
 		            int waitResult = Driver.Rs232.WaitForSingleObject(this.muOverlappedW.hEvent, -1);
 		            if (waitResult == 0)
 		            {
-		                if (Driver.Rs232.GetOverlappedResult(this.mhRS, ref this.muOverlappedW, ref bytesWritten, 0) == 0)
+		                if (Driver.Rs232.GetOverlappedResult(this.mhRS, overlapped, ref bytesWritten, 0) == 0)
 		                {
 		                    result = true;
 		                }
 		                else
 		                {
-		                    this.mbWaitOnRead = false;
+		                    this.mbWaitOnWrite = false;
 		                    if (this.TxCompletedEvent != null)
 		                    {
 		                        this.TxCompletedEvent(this);
@@ -753,7 +803,10 @@ namespace MelsaZo
 		        {
 		            result = false;
 		        }
+		        txBuf.Free();
+		        Marshal.FreeHGlobal(overlapped);
 		        Driver.Rs232.CloseHandle(this.muOverlappedW.hEvent);
+		        this.mbWaitOnWrite = false;
 		        return result;
 		    }
 		    
@@ -777,8 +830,9 @@ namespace MelsaZo
 		    }
 		    
 		    /// <summary>
-		    /// Reads exactly Bytes2Read bytes into InputStream. In non-overlapped mode fewer bytes
-		    /// before the time-out throw, so a short or missing reply always ends as an exception.
+		    /// Reads Bytes2Read bytes into InputStream and returns the count read. In non-overlapped
+		    /// mode fewer bytes before the time-out throw, so a short or missing reply always ends as
+		    /// an exception; in overlapped mode InputStream holds only the bytes that came.
 		    /// </summary>
 		    public int Read(int Bytes2Read)
 		    {
@@ -797,6 +851,7 @@ namespace MelsaZo
 		            if (this.meMode == Driver.Rs232.Mode.Overlapped)
 		            {
 		                this.pHandleOverlappedRead(Bytes2Read);
+		                result = this.mabtRxBuf.Length;
 		            }
 		            else
 		            {
@@ -811,9 +866,13 @@ namespace MelsaZo
 		                {
 		                    throw new IOTimeoutException("Timeout error");
 		                }
-		                this.mbWaitOnRead = true;
+		                this.mbWaitOnRead = false;
 		                result = bytesRead;
 		            }
+		        }
+		        catch (IOTimeoutException)
+		        {
+		            throw;
 		        }
 		        catch (Exception ex)
 		        {

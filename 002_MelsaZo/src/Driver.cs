@@ -510,6 +510,10 @@ namespace MelsaZo
 		/// </summary>
 		private int commErrorsCnt;
 		private bool idOpenPortEachTime;
+		/// <summary>
+		/// Polling as the user set it; the timer itself is also stopped while a cycle runs.
+		/// </summary>
+		private bool idAsyncReadingEnable;
 		private Driver.enID.errorValues idError;
 		public Driver.parametri Parameters;
 		/// <summary>
@@ -668,6 +672,7 @@ namespace MelsaZo
 			}
 			set
 			{
+				this.idAsyncReadingEnable = value;
 				this.TimerInt.Enabled = value;
 			}
 		}
@@ -713,7 +718,9 @@ namespace MelsaZo
 				this.cSstructure[this.cSstructureIndex].Over = this.cS.Over;
 				this.cSstructure[this.cSstructureIndex].Under = this.cS.Under;
 				// Each array may be null (for example no decimal registers), so each copy is
-				// guarded on its own and a null one is left as is.
+				// guarded on its own; a null decimals plan also clears the slot's one.
+				this.cSstructure[this.cSstructureIndex].dString = null;
+				this.cSstructure[this.cSstructureIndex].dStructure = null;
 				try
 				{
 					this.cSstructure[this.cSstructureIndex].cString = new Driver.communication_String[this.cS.cString.Length];
@@ -787,7 +794,7 @@ namespace MelsaZo
 							int lastDecimalString = this.cSstructure[1].dString.Length - 1;
 							for (int index = 0; index <= lastDecimalString; index++)
 							{
-								readOk = this._ReadDecimals(this.cSstructure[1].dString[index], 1);
+								readOk &= this._ReadDecimals(this.cSstructure[1].dString[index], 1);
 							}
 							if (!readOk)
 							{
@@ -815,7 +822,7 @@ namespace MelsaZo
 							int lastCommunicationString = this.cSstructure[1].cString.Length - 1;
 							for (int index = 0; index <= lastCommunicationString; index++)
 							{
-								readOk = this._ReadParameters(this.cSstructure[1].cString[index], 1);
+								readOk &= this._ReadParameters(this.cSstructure[1].cString[index], 1);
 							}
 							if (!readOk)
 							{
@@ -887,10 +894,13 @@ namespace MelsaZo
 					this.AsyncReadingEvent(false, true);
 				}
 			}
-			// Released and restarted even after an exception, because the catch above does not
-			// rethrow.
+			// Released, and restarted unless polling was switched off meanwhile, even after an
+			// exception, because the catch above does not rethrow.
 			this.comUsed = false;
-			this.TimerInt.Start();
+			if (this.idAsyncReadingEnable)
+			{
+				this.TimerInt.Start();
+			}
 		}
 		
 		/// <summary>
@@ -1379,12 +1389,17 @@ namespace MelsaZo
 						stringIndex++;
 					}
 				}
+				else
+				{
+					this.cS.dString = null;
+					this.cS.dStructure = null;
+				}
 				this.cS.pStructure = new Driver.parameter_Structure[instrData.parameterArray.Length];
 				Array.Copy(instrData.parameterArray, this.cS.pStructure, this.cS.pStructure.Length);
 				// The plan takes effect on the next timer tick, not here; instrIndex selects the
 				// cSstructure slot it is copied into.
-				this.cSstructureUpdated = true;
 				this.cSstructureIndex = instrIndex;
+				this.cSstructureUpdated = true;
 			}
 		}
 		
@@ -1741,9 +1756,9 @@ namespace MelsaZo
 				}
 				else
 				{
-					// Seconds shown as minutes.seconds, e.g. 125 gives "2.05". The minutes part
-					// uses the rounded value and the seconds part the unrounded remainder.
-					this.InstParams[arrayIndex].Pid_Ti_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Pid_Ti)) / 60L).ToString() + "." + Strings.Format(this.InstParams[arrayIndex].Pid_Ti % 60f, "00");
+					// Seconds shown as minutes.seconds, e.g. 125 gives "2.05"; both parts use the
+					// rounded value.
+					this.InstParams[arrayIndex].Pid_Ti_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Pid_Ti)) / 60L).ToString() + "." + Strings.Format(Math.Round((double)this.InstParams[arrayIndex].Pid_Ti) % 60.0, "00");
 					this.InstParams[arrayIndex].Pid_Ti_ReadString = false;
 				}
 			}
@@ -1757,7 +1772,7 @@ namespace MelsaZo
 				}
 				else
 				{
-					this.InstParams[arrayIndex].Pid_Td_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Pid_Td)) / 60L).ToString() + "." + Strings.Format(this.InstParams[arrayIndex].Pid_Td % 60f, "00");
+					this.InstParams[arrayIndex].Pid_Td_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Pid_Td)) / 60L).ToString() + "." + Strings.Format(Math.Round((double)this.InstParams[arrayIndex].Pid_Td) % 60.0, "00");
 					this.InstParams[arrayIndex].Pid_Td_ReadString = false;
 				}
 			}
@@ -1845,7 +1860,7 @@ namespace MelsaZo
 				else
 				{
 					this.InstParams[arrayIndex].Timer_Value = value;
-					this.InstParams[arrayIndex].Timer_Value_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Timer_Value)) / 60L).ToString() + "." + Strings.Format(this.InstParams[arrayIndex].Timer_Value % 60f, "00");
+					this.InstParams[arrayIndex].Timer_Value_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Timer_Value)) / 60L).ToString() + "." + Strings.Format(Math.Round((double)this.InstParams[arrayIndex].Timer_Value) % 60.0, "00");
 					this.InstParams[arrayIndex].Timer_Value_ReadString = false;
 				}
 			}
@@ -1983,9 +1998,8 @@ namespace MelsaZo
 				}
 				int lowPart = (int)this.idReply[4];
 				int highPart = checked(256 * (int)this.idReply[3]);
-				// Integer division before the float conversion, so the fraction is lost, e.g. 215
-				// gives 2, not 2.15.
-				float revision = checked(lowPart + highPart) / 100;
+				// E.g. 215 gives 2.15.
+				float revision = checked(lowPart + highPart) / 100f;
 				result = revision;
 			}
 			catch (Exception ex)
@@ -3617,8 +3631,9 @@ namespace MelsaZo
 		}
 		
 		/// <summary>
-		/// Compares written and read-back values scaled by 10^decimals for each entry marked
-		/// toWrite. On the first mismatch it stores that name and returns false.
+		/// Compares written and read-back values scaled by 10^decimals and rounded, as they are
+		/// written, for each entry marked toWrite. On the first mismatch it stores that name and
+		/// returns false.
 		/// </summary>
 		private bool _K1x_CheckRecipe(ref Driver.strctr_Recipe_K1x recipe)
 		{
@@ -3628,7 +3643,7 @@ namespace MelsaZo
 				for (int index = 0; index < parameters.Length; index++)
 				{
 					Driver.strctr_Parameter_Recipe_K1x parameter = parameters[index];
-					if (parameter.toWrite && parameter.valueW * Math.Pow(10.0, (double)parameter.decimals) != parameter.valueR * Math.Pow(10.0, (double)parameter.decimals))
+					if (parameter.toWrite && Math.Round(parameter.valueW * Math.Pow(10.0, (double)parameter.decimals)) != Math.Round(parameter.valueR * Math.Pow(10.0, (double)parameter.decimals)))
 					{
 						recipe.parameterName = parameter.name;
 						throw new Exception();
@@ -3926,8 +3941,8 @@ namespace MelsaZo
 		}
 		
 		/// <summary>
-		/// Checks the reply CRC, then the echo rules of the request's function code (3, 6 or 16).
-		/// Any other function code is rejected.
+		/// Checks the reply CRC, then the echo rules of the request's function code (1, 3, 5, 6
+		/// or 16). Any other function code is rejected.
 		/// </summary>
 		private bool ReplyCheck(byte[] byteToSend)
 		{
@@ -3958,6 +3973,7 @@ namespace MelsaZo
 				}
 				switch (byteToSend[1])
 				{
+				case 1:
 				case 3:
 					if (this.idReply.Length < 3)
 					{
@@ -3972,14 +3988,15 @@ namespace MelsaZo
 						return false;
 					}
 					// The byte count must be twice the register count requested, e.g. 5 registers
-					// give 10.
-					if (byteToSend[5] * 2 != this.idReply[2])
+					// give 10; a coil read (function 1) gives one byte per 8 coils.
+					if ((byteToSend[1] == 1 ? (byteToSend[5] + 7) / 8 : byteToSend[5] * 2) != this.idReply[2])
 					{
 						return false;
 					}
 					return true;
+				case 5:
 				case 6:
-					// A function 6 reply is an exact echo of the request, CRC included.
+					// A function 5 or 6 reply is an exact echo of the request, CRC included.
 					if (this.idReply.Length != byteToSend.Length)
 					{
 						return false;
@@ -4007,7 +4024,6 @@ namespace MelsaZo
 						}
 					}
 					return true;
-				// Coil functions 1 and 5 fall here, so their Send calls always return false.
 				default:
 					return false;
 				}

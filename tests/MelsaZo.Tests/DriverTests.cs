@@ -23,15 +23,17 @@ namespace MelsaZoTests
 			}
 		}
 
-		// No device at all, and a device that is no serial line (SetCommState fails there).
+		// No device at all, and a device that is no serial line (SetCommState fails there); the
+		// failed check leaves the port closed.
 		[Theory]
 		[InlineData(null)]
 		[InlineData("/dev/null")]
 		public void ComPort_WithoutSerialDevice_FailsCleanly(string device)
 		{
 			int port = Link(device);
-			Assert.False(NewDriver(port).ComPort_Check(port));
-			Assert.False(NewDriver(port).ComPort_Open(port));
+			Driver driver = NewDriver(port);
+			Assert.False(driver.ComPort_Check(port));
+			Assert.False(driver.ComPort_Open(port));
 		}
 	}
 
@@ -45,9 +47,14 @@ namespace MelsaZoTests
 			{
 				Driver driver = instrument.NewDriver();
 				driver.SetParameters(new Driver.instrument_Structure { Type = "K1X CONTROLLER", Under = -200f, Over = 1200f, parameterArray = new[] { P("MEAS", 1, 20), P("SP1", 2, 1), P("AL1_S", 3) } });
+				// Polling switched off during the cycle stays off after it.
+				driver.AsyncReading += (start, end) => { if (start) driver.AsyncReading_Enable = false; };
 				Ticks ticks = new Ticks(driver);
 				ticks.Wait();
-				ticks.Stop();
+				while (driver.comUsed)
+					Thread.Sleep(10);
+				Thread.Sleep(50);
+				Assert.False(driver.AsyncReading_Enable);
 				Assert.True(ticks.Started);
 				Driver.parametri values = driver.InstParams[1];
 				Assert.Equal(-12.5f, values.Meas);
@@ -77,6 +84,36 @@ namespace MelsaZoTests
 				Assert.Equal(123.4f, values.Timer_Value);
 				Assert.Equal("2.03", values.Timer_Value_String);
 				Assert.Equal("ERR", values.SetPoint_2_String);
+			}
+		}
+
+		// The stand-in refuses function 4, so the first of the two blocks fails.
+		[Fact]
+		public void Polling_FailedEarlyBlock_RaisesComError()
+		{
+			using (StandIn instrument = new StandIn("20=250"))
+			{
+				Driver driver = instrument.NewDriver();
+				int comErrors = 0;
+				driver.ErrorViewer += e => { if (e.ErrorType == Driver.enID.errorType.ComError) Interlocked.Increment(ref comErrors); };
+				Install(driver, "K1X CONTROLLER", new Driver.parameter_Structure { ID = "MEAS", ReadF = 4, Register = 1 }, P("SP1", 20, 1));
+				Assert.Equal(1, comErrors);
+				Assert.Equal(25f, driver.InstParams[1].SetPoint_1);
+			}
+		}
+
+		// The first plan, with a decimals register, was made for address 1, where nothing answers.
+		[Fact]
+		public void SetParameters_WithoutDecimals_DropsTheEarlierDecimalsReads()
+		{
+			using (StandIn instrument = new StandIn("address=2", "1=234"))
+			{
+				Driver driver = instrument.NewDriver();
+				driver.SetParameters(new Driver.instrument_Structure { Type = "K1X CONTROLLER", Under = -200f, Over = 1200f, parameterArray = new[] { P("MEAS", 1, 20) } });
+				driver.set_Instr_Address(1, 2);
+				Install(driver, "K1X CONTROLLER", P("MEAS", 1, 1));
+				Assert.Equal("", driver.InstParams[1].Meas_String);
+				Assert.Equal(23.4f, driver.InstParams[1].Meas);
 			}
 		}
 
@@ -239,7 +276,7 @@ namespace MelsaZoTests
 		}
 
 		[Fact]
-		public void K1P_ReadBaseLimits_ReadsLimits_AndHasNoRealDataOnceNotAProgrammer()
+		public void K1P_ReadBaseLimits_ReadsLimits_AndOnceNotAProgrammer_NeitherReadsNorRuns()
 		{
 			using (StandIn instrument = new StandIn(Programmer))
 			{
@@ -250,6 +287,8 @@ namespace MelsaZoTests
 				Assert.Equal(16, limits.segmentsPerProgram);
 				Install(driver, "K1X CONTROLLER", P("MEAS", 1, 1));
 				Assert.False(driver.K1P_ReadBaseLimits().areRealData);
+				Assert.False(driver.K1P_ManageProgram(1, Status.Run));
+				Assert.Equal(Status.Idle_BuzzerSilent, driver.K1PStatus.deviceStatus.programmerStatus);
 			}
 		}
 

@@ -93,7 +93,7 @@ namespace MelsaZoTests
 			Assert.True(ended.Wait(10000), "no poll cycle ended");
 		}
 
-		/// <summary>The cycle restarts the timer as it ends, so wait until it has let go of the line.</summary>
+		/// <summary>Waits until the cycle has let go of the line, then stops polling.</summary>
 		public void Stop()
 		{
 			while (driver.comUsed)
