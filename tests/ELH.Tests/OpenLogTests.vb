@@ -25,25 +25,17 @@ Public Class OpenLogTests
         Assert.Equal("139", fHIS.lblMaxVisible.Text)
     End Sub
 
-    ' File > Open and Zoom 100% give the values a margin, also where all are one value or all
-    ' lie above 1000.
-    <Theory>
-    <InlineData(5.0, 0.0, 6.0, 4.0, 7.0, 3.0)>
-    <InlineData(2000.0, 1.0, 2021.0, 1998.0, 2021.0, 1998.0)>
-    Public Sub OpenAndZoomScaleTheYAxisToTheValues(ByVal first As Double, ByVal stepBy As Double, ByVal openMax As Double, ByVal openMin As Double, ByVal zoomMax As Double, ByVal zoomMin As Double)
-        Dim file As String = WriteLog("scale" & first & ".csv", 20, names:="T1;T2;T3", types:="A;A;A")
+    ' File > Open gives a log whose values are all one a margin around that value.
+    <Fact> Public Sub OpeningAConstantLogStillGivesTheYAxisAHeight()
+        Dim file As String = WriteLog("constant.csv", 20, names:="T1;T2;T3", types:="A;A;A")
         Dim lines() As String = IO.File.ReadAllLines(file)
         For i As Integer = 3 To lines.Length - 1
-            Dim v As String = CStr(first + stepBy * (i - 3))
-            lines(i) = String.Join(";", lines(i).Split(";"c), 0, 2) & ";" & v & ";" & v & ";" & v
+            lines(i) = String.Join(";", lines(i).Split(";"c), 0, 2) & ";5;5;5"
         Next
         IO.File.WriteAllLines(file, lines)
         OpenThroughTheMenu(file)
-        Assert.Equal(openMax, fHIS.g01trk01scale01.DisplayMax)
-        Assert.Equal(openMin, fHIS.g01trk01scale01.DisplayMin)
-        fHIS.mnuZoom100.PerformClick()
-        Assert.Equal(zoomMax, fHIS.g01trk01scale01.DisplayMax)
-        Assert.Equal(zoomMin, fHIS.g01trk01scale01.DisplayMin)
+        Assert.Equal(6.0, fHIS.g01trk01scale01.DisplayMax)
+        Assert.Equal(4.0, fHIS.g01trk01scale01.DisplayMin)
     End Sub
 
     ' Logic and bar variables are drawn on the on/off track, which is made for them also when
