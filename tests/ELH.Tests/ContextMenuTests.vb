@@ -180,7 +180,7 @@ Public Class ContextMenuTests
         MoveCursor(8)
         Assert.Equal(Format(108, "0.00"), band.lblStopBand.Text)
         Assert.Equal(Format(5, "0.00"), band.lblDifference.Text)
-        Assert.Equal(Format(dataReaded.dateFirst.AddSeconds(80), fHIS.grG1.XLabelFormat), band.lblStopTime.Text)
+        Assert.Equal(Format(Date.FromOADate(50 / 86400), Formats.f_TimeLong), band.lblDifferenceTime.Text)
         Assert.Equal(Format(0.1, "0.00"), band.lblGradient.Text)
         Assert.True(fHIS.g01bi01.StartValue < fHIS.g01bi01.StopValue)
 

@@ -25,7 +25,7 @@ Public Class OpenLogTests
         Assert.Equal("139", fHIS.lblMaxVisible.Text)
     End Sub
 
-    ' File > Open gives a log whose values are all one a margin around that value.
+    ' File > Open puts a margin around a log whose values are all one value.
     <Fact> Public Sub OpeningAConstantLogStillGivesTheYAxisAHeight()
         Dim file As String = WriteLog("constant.csv", 20, names:="T1;T2;T3", types:="A;A;A")
         Dim lines() As String = IO.File.ReadAllLines(file)

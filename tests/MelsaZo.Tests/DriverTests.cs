@@ -51,9 +51,7 @@ namespace MelsaZoTests
 				driver.AsyncReading += (start, end) => { if (start) driver.AsyncReading_Enable = false; };
 				Ticks ticks = new Ticks(driver);
 				ticks.Wait();
-				while (driver.comUsed)
-					Thread.Sleep(10);
-				Thread.Sleep(50);
+				ticks.Idle();
 				Assert.False(driver.AsyncReading_Enable);
 				Assert.True(ticks.Started);
 				Driver.parametri values = driver.InstParams[1];

@@ -93,12 +93,18 @@ namespace MelsaZoTests
 			Assert.True(ended.Wait(10000), "no poll cycle ended");
 		}
 
-		/// <summary>Waits until the cycle has let go of the line, then stops polling.</summary>
-		public void Stop()
+		/// <summary>Waits until the cycle has let go of the line.</summary>
+		public void Idle()
 		{
 			while (driver.comUsed)
 				Thread.Sleep(10);
 			Thread.Sleep(50);
+		}
+
+		/// <summary>Waits until the cycle has let go of the line, then stops polling.</summary>
+		public void Stop()
+		{
+			Idle();
 			driver.AsyncReading_Enable = false;
 		}
 	}
