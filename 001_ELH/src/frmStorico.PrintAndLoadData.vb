@@ -28,9 +28,9 @@ Partial Public Class frmStorico
         Dim lsColorWidth, lsColorHeight As Single ' dimensioni simbolo colore
 
 
-        ' the Y of the base line of the page.
-        Const baseLineY As Single = 1090.567
-        Const baseLineX As Single = 747.5799
+        ' Width and height of the landscape page inside the margins.
+        Const printWidth As Single = 1090.567
+        Const printHeight As Single = 747.5799
 
         margins = 39
         ReDim textHIntervals(10)
@@ -55,7 +55,7 @@ Partial Public Class frmStorico
         Dim x As Single
         Dim y As Single
         ' This centres the title horizontally between the margins.
-        x = margins + (baseLineY - textSize.Width) / 2
+        x = margins + (printWidth - textSize.Width) / 2
         y = margins
         pd_ev.Graphics.DrawString(ft, fontTitle, brush, x, y)
 
@@ -124,15 +124,15 @@ Partial Public Class frmStorico
         stringTitle = Main.gR.GetString("FHIS.Print.02", Main.ci)
         textSize = pd_ev.Graphics.MeasureString(stringTitle, fontTitle)
         ' textVIntervals(0) is the left edge of the legend box, whose right edge is at margins +
-        ' baseLineY. The box is the widest legend text plus 2.5 cm wide.
-        textVIntervals(0) = margins + baseLineY - 2.5 * 39.36996 - legendWidth 'distanza di 2.5 cm dalla leg.
+        ' printWidth. The box is the widest legend text plus 2.5 cm wide.
+        textVIntervals(0) = margins + printWidth - 2.5 * 39.36996 - legendWidth 'distanza di 2.5 cm dalla leg.
         textHIntervals(0) = margins + legendWidth + 0.5 * 39.36996 'distanza di 0.5 cm dalla leg.
         textVIntervals(1) = textSize.Width 'width of titles
         textHIntervals(1) = legendHeight * (ce + 1) + 1.5 * 39.36996
-        textVIntervals(2) = textVIntervals(0) + (margins + baseLineY - textVIntervals(0) - textVIntervals(1)) / 2 ' left
+        textVIntervals(2) = textVIntervals(0) + (margins + printWidth - textVIntervals(0) - textVIntervals(1)) / 2 ' left
         ' textHIntervals(2) is the top of the legend box. It is placed so the box is roughly
         ' centred vertically.
-        textHIntervals(2) = textHIntervals(0) + (baseLineX - textHIntervals(1)) / 2 ' top
+        textHIntervals(2) = textHIntervals(0) + (printHeight - textHIntervals(1)) / 2 ' top
 
 
         pd_ev.Graphics.DrawString(stringTitle, fontTitle, brush, textVIntervals(2), textHIntervals(2) - legendHeight)
@@ -140,7 +140,7 @@ Partial Public Class frmStorico
         'rettangolo
         pen = New Pen(Color.Black, 1)
 
-        textVIntervals(3) = margins + baseLineY
+        textVIntervals(3) = margins + printWidth
         textHIntervals(3) = textHIntervals(2)
         ' The box is one legend line per variable tall, plus 1 cm of padding.
         textHIntervals(4) = textHIntervals(3) + legendHeight * ce + 1 * 39.36996
@@ -290,7 +290,7 @@ Partial Public Class frmStorico
         ' The chart gets whatever is left to the left of the legend box, keeping a 0.5 cm gap from
         ' it.
         graphWidth = textVIntervals(0) - 0.5 * 39.36996 - graphX
-        graphHeight = margins + baseLineX - graphY
+        graphHeight = margins + printHeight - graphY
 
         'dimensiono l'immagine al limite su uno stesso foglio
         grG1.BackColor = Color.White
@@ -301,7 +301,7 @@ Partial Public Class frmStorico
         ' 300 and the image is centred vertically. Otherwise the width is reduced instead.
         If (grG1.Width / grG1.Height) > (graphWidth / graphHeight) Then
             graphHeight = graphHeight * ((graphWidth / graphHeight)) / ((grG1.Width * 1# / grG1.Height))
-            graphY = graphY + (margins + baseLineX - graphY - graphHeight) / 2
+            graphY = graphY + (margins + printHeight - graphY - graphHeight) / 2
         Else
             graphWidth = graphWidth / ((graphWidth / graphHeight) * 1#) * (grG1.Width * 1# / grG1.Height)
         End If
