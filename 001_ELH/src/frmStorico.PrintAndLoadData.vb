@@ -338,16 +338,16 @@ err:
     Private Sub LoadAfterDateChange(ByVal dateMinD As Double, ByVal dateMaxD As Double)
         Dim dateMin As DateTime
         Dim dateMax As DateTime
-        Dim days As Int64
+        Dim seconds As Int64
         Dim nReg As Int64
 
         dateMin = DateTime.FromOADate(dateMinD)
         dateMax = DateTime.FromOADate(dateMaxD)
 
-        ' Despite the name, days holds seconds. Dividing by seconds per record gives the record
-        ' count, for example one day at 60 s per record gives 1440.
-        days = DateDiff(DateInterval.Second, dateMin, dateMax)
-        nReg = days \ Math.Round(dataReaded.dateStep * 86400)
+        ' Dividing by seconds per record gives the record count, for example one day at 60 s per
+        ' record gives 1440.
+        seconds = DateDiff(DateInterval.Second, dateMin, dateMax)
+        nReg = seconds \ Math.Round(dataReaded.dateStep * 86400)
         ' now I have the number of records between the two date
         ' and I can load them in the graph
 
@@ -369,9 +369,9 @@ err:
         Dim fileNumber As Integer = FreeFile()
         Dim nSkip, sdf As Int64
         Dim pValues() As Single = New Single(dataReaded.varsCount - 1) {}
-        Dim minValues() As Single = New Single(dataReaded.varsCount - 1) {}
         Dim maxValues() As Single = New Single(dataReaded.varsCount - 1) {}
-        Dim pValuesInt() As Boolean = New Boolean(dataReaded.varsCount - 1) {}
+        Dim minValues() As Single = New Single(dataReaded.varsCount - 1) {}
+        Dim lastWasHigh() As Boolean = New Boolean(dataReaded.varsCount - 1) {}
         Dim pIndex As Integer
         Dim pData As DateTime
         Dim minIndexDate As DateTime
@@ -438,18 +438,17 @@ err:
                         FileGet(fileNumber, pData)
                         FileGet(fileNumber, pValues)
                         If j = 0 Then
-                            Array.Copy(pValues, minValues, pValues.Length)
                             Array.Copy(pValues, maxValues, pValues.Length)
+                            Array.Copy(pValues, minValues, pValues.Length)
                             minIndexDate = pData
                             lastIndexDate = pData
                         Else
                             lastIndexDate = pData
                             For pIndex = 0 To pValues.Length - 1
-                                ' Despite their names, minValues keeps the largest value of the
-                                ' group and maxValues the smallest. pValuesInt is True when the
-                                ' latest change was a new high and False when it was a new low.
-                                If minValues(pIndex) < pValues(pIndex) Then minValues(pIndex) = pValues(pIndex) : pValuesInt(pIndex) = True
-                                If maxValues(pIndex) > pValues(pIndex) Then maxValues(pIndex) = pValues(pIndex) : pValuesInt(pIndex) = False
+                                ' lastWasHigh is True when the latest change was a new high and
+                                ' False when it was a new low.
+                                If maxValues(pIndex) < pValues(pIndex) Then maxValues(pIndex) = pValues(pIndex) : lastWasHigh(pIndex) = True
+                                If minValues(pIndex) > pValues(pIndex) Then minValues(pIndex) = pValues(pIndex) : lastWasHigh(pIndex) = False
                             Next
                         End If
                     Next
@@ -465,19 +464,19 @@ err:
                     ' extreme goes at the group's first date.
                     For j = 0 To Variabile.Length - 1
                         If Variabile(j).Used Then
-                            If Not pValuesInt(Variabile(j).Index) Then
-                                grG1.cstAddXY(j, minIndexDate.ToOADate(), minValues(Variabile(j).Index))
-                            Else
+                            If Not lastWasHigh(Variabile(j).Index) Then
                                 grG1.cstAddXY(j, minIndexDate.ToOADate(), maxValues(Variabile(j).Index))
+                            Else
+                                grG1.cstAddXY(j, minIndexDate.ToOADate(), minValues(Variabile(j).Index))
                             End If
                         End If
                     Next
                     For j = 0 To Variabile.Length - 1
                         If Variabile(j).Used Then
-                            If pValuesInt(Variabile(j).Index) Then
-                                grG1.cstAddXY(j, lastIndexDate.ToOADate(), minValues(Variabile(j).Index))
-                            Else
+                            If lastWasHigh(Variabile(j).Index) Then
                                 grG1.cstAddXY(j, lastIndexDate.ToOADate(), maxValues(Variabile(j).Index))
+                            Else
+                                grG1.cstAddXY(j, lastIndexDate.ToOADate(), minValues(Variabile(j).Index))
                             End If
                         End If
                     Next
