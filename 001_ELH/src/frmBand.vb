@@ -64,10 +64,10 @@ Public Class frmBand
         lbl03T.Left = k
         lbl04T.Left = k
         lbl06.Left = k
-        Dim knn As Integer = lbl02T.Width
-        If knn < lbl03T.Width Then knn = lbl03T.Width
-        If knn < lbl04T.Width Then knn = lbl04T.Width
-        k = k + knn + 8
+        Dim widestTimeCaption As Integer = lbl02T.Width
+        If widestTimeCaption < lbl03T.Width Then widestTimeCaption = lbl03T.Width
+        If widestTimeCaption < lbl04T.Width Then widestTimeCaption = lbl04T.Width
+        k = k + widestTimeCaption + 8
         lblStartTime.Left = k
         lblStopTime.Left = k
         lblDifferenceTime.Left = k

@@ -18,7 +18,7 @@ Partial Public Class frmStorico
         Public Selezionato As String
         Public Acceso As String
     End Structure
-    Private Enum axixLimit As Byte
+    Private Enum axisLimit As Byte
         none = 0
         maxY = 1
         minY = 2
@@ -46,25 +46,25 @@ Partial Public Class frmStorico
 
         If e.Button = Windows.Forms.MouseButtons.Middle Then
             'cambiamento limite assi
-            axisLmt = axixLimit.none
+            axisLmt = axisLimit.none
             ' Middle-click hit test uses the bounds of the limit text boxes, even while they are
             ' hidden. Edges do not count. Only txtYMax's horizontal span is tested, so txtYMin
             ' must share its column.
             If e.X > txtYMax.Left And e.X < txtYMax.Left + txtYMax.Width Then
                 If e.Y > txtYMax.Top And e.Y < txtYMax.Top + txtYMax.Height Then
-                    axisLmt = axixLimit.maxY
+                    axisLmt = axisLimit.maxY
                 End If
                 If e.Y > txtYMin.Top And e.Y < txtYMin.Top + txtYMin.Height Then
-                    axisLmt = axixLimit.minY
+                    axisLmt = axisLimit.minY
                 End If
             End If
             ' Tested after the Y boxes, so an X box wins where the regions overlap.
             If e.Y > txtXMax.Top And e.Y < txtXMax.Top + txtXMax.Height Then
                 If e.X > txtXMax.Left And e.X < txtXMax.Left + txtXMax.Width Then
-                    axisLmt = axixLimit.maxX
+                    axisLmt = axisLimit.maxX
                 End If
                 If e.X > txtXMin.Left And e.X < txtXMin.Left + txtXMin.Width Then
-                    axisLmt = axixLimit.minX
+                    axisLmt = axisLimit.minX
                 End If
             End If
 
@@ -95,8 +95,8 @@ Partial Public Class frmStorico
 
         Select Case bandAction
             Case bandActions.None
-                Dim ricerca As String = strTime
-                ricerca &= Format$(Date.FromOADate(X), Main.Formats.f_DateShort & " " & Main.Formats.f_TimeLong) & ch
+                Dim cursorText As String = strTime
+                cursorText &= Format$(Date.FromOADate(X), Main.Formats.f_DateShort & " " & Main.Formats.f_TimeLong) & ch
                 Dim i As Integer
                 Dim val As String
                 ' Indexes 0 to 11 are both the variable slots and the trend indexes passed to
@@ -104,7 +104,7 @@ Partial Public Class frmStorico
                 For i = 0 To 11
                     If Main.Variabile(i).Used Then
                         If Main.Variabile(i).Type = Main.VariableType.Analog Then
-                            ricerca &= Format$(grG1.cstCursorValue(i), historicLimits.graphFormatY) & " = " & Main.Variabile(i).Name & ch
+                            cursorText &= Format$(grG1.cstCursorValue(i), historicLimits.graphFormatY) & " = " & Main.Variabile(i).Name & ch
                         Else
                             ' Digital values below 0.5 read as OFF.
                             If grG1.cstCursorValue(i) < 0.5 Then
@@ -112,14 +112,14 @@ Partial Public Class frmStorico
                             Else
                                 val = "ON"
                             End If
-                            ricerca &= val & " = " & Main.Variabile(i).Name & ch
+                            cursorText &= val & " = " & Main.Variabile(i).Name & ch
                         End If
                     End If
                 Next
 
                 ' Removes the trailing line feed left by the last variable.
-                ricerca = ricerca.TrimEnd(ch)
-                grG1.DataCursorWindowtext = ricerca
+                cursorText = cursorText.TrimEnd(ch)
+                grG1.DataCursorWindowtext = cursorText
 
 
             Case bandActions.Create
@@ -182,23 +182,23 @@ Partial Public Class frmStorico
     End Sub
     Private Sub grG1_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grG1.DoubleClick
         Select Case axisLmt
-            Case axixLimit.maxX
+            Case axisLimit.maxX
                 ' Reset so that the next LostFocus applies the edit.
                 DateChangingAlreadyDone = False
                 txtXMax.Text = Format$(Date.FromOADate(grG1.XDisplayMax), grG1.XLabelFormat)
                 txtXMax.Visible = True
                 txtXMax.Focus()
-            Case axixLimit.maxY
+            Case axisLimit.maxY
                 DateChangingAlreadyDone = False
                 txtYMax.Text = Format$(g01trk01scale01.DisplayMax, g01trk01scale01.LabelFormat)
                 txtYMax.Visible = True
                 txtYMax.Focus()
-            Case axixLimit.minX
+            Case axisLimit.minX
                 DateChangingAlreadyDone = False
                 txtXMin.Text = Format$(Date.FromOADate(grG1.XDisplayMin), grG1.XLabelFormat)
                 txtXMin.Visible = True
                 txtXMin.Focus()
-            Case axixLimit.minY
+            Case axisLimit.minY
                 DateChangingAlreadyDone = False
                 txtYMin.Text = Format$(g01trk01scale01.DisplayMin, g01trk01scale01.LabelFormat)
                 txtYMin.Visible = True
@@ -227,59 +227,59 @@ Partial Public Class frmStorico
             Exit Sub
         End If
         DateChangingAlreadyDone = Not DateChangingAlreadyDone
-        Dim rtfms As Double
-        Dim rtfms_Max As Double
-        Dim rtfms_Min As Double
+        Dim newLimit As Double
+        Dim limitMax As Double
+        Dim limitMin As Double
         ' Clamp range follows the number of decimals shown, e.g. "0.0" allows -199.9 to 999.9.
         Select Case historicLimits.graphFormatY
             Case "0"
-                rtfms_Max = 9999
-                rtfms_Min = -1999
+                limitMax = 9999
+                limitMin = -1999
             Case "0.0"
-                rtfms_Max = 999.9
-                rtfms_Min = -199.9
+                limitMax = 999.9
+                limitMin = -199.9
             Case "0.00"
-                rtfms_Max = 99.99
-                rtfms_Min = -19.99
+                limitMax = 99.99
+                limitMin = -19.99
             Case "0.000"
-                rtfms_Max = 9.999
-                rtfms_Min = -1.999
+                limitMax = 9.999
+                limitMin = -1.999
         End Select
         Select Case sender.name
             Case txtYMax.Name
                 Try
-                    rtfms = CDbl(txtYMax.Text)
+                    newLimit = CDbl(txtYMax.Text)
                     ' A maximum below the displayed minimum is ignored. Exit Select still hides
                     ' the box and refreshes the statistics.
-                    If rtfms < g01trk01scale01.DisplayMin Then Exit Select
-                    If rtfms > rtfms_Max Then rtfms = rtfms_Max
+                    If newLimit < g01trk01scale01.DisplayMin Then Exit Select
+                    If newLimit > limitMax Then newLimit = limitMax
                     ' The scale's full range is only widened, never narrowed, so it always
                     ' contains the displayed limit.
-                    If g01trk01scale01.Max < rtfms Then g01trk01scale01.Max = rtfms
-                    g01trk01scale01.DisplayMax = rtfms
+                    If g01trk01scale01.Max < newLimit Then g01trk01scale01.Max = newLimit
+                    g01trk01scale01.DisplayMax = newLimit
                 Catch ex As Exception
                 End Try
             Case txtYMin.Name
                 Try
-                    rtfms = CDbl(txtYMin.Text)
-                    If rtfms > g01trk01scale01.DisplayMax Then Exit Select
-                    If rtfms < rtfms_Min Then rtfms = rtfms_Min
-                    If g01trk01scale01.Min > rtfms Then g01trk01scale01.Min = rtfms
-                    g01trk01scale01.DisplayMin = rtfms
+                    newLimit = CDbl(txtYMin.Text)
+                    If newLimit > g01trk01scale01.DisplayMax Then Exit Select
+                    If newLimit < limitMin Then newLimit = limitMin
+                    If g01trk01scale01.Min > newLimit Then g01trk01scale01.Min = newLimit
+                    g01trk01scale01.DisplayMin = newLimit
                 Catch ex As Exception
                 End Try
             Case txtXMax.Name
                 Try
-                    Dim rtfms_Date As Date
-                    rtfms_Date = CDate(txtXMax.Text)
-                    rtfms = rtfms_Date.ToOADate
-                    If rtfms < grG1.XMin Then Exit Select
+                    Dim limitDate As Date
+                    limitDate = CDate(txtXMax.Text)
+                    newLimit = limitDate.ToOADate
+                    If newLimit < grG1.XMin Then Exit Select
                     ' The X maximum is capped at the last recorded date. Data is reloaded before
                     ' the axis limits change.
-                    If rtfms > dataReaded.dateLast.ToOADate Then rtfms = dataReaded.dateLast.ToOADate
-                    LoadAfterDateChange(grG1.XMin, rtfms)
-                    grG1.XMax = rtfms
-                    grG1.XDisplayMax = rtfms
+                    If newLimit > dataReaded.dateLast.ToOADate Then newLimit = dataReaded.dateLast.ToOADate
+                    LoadAfterDateChange(grG1.XMin, newLimit)
+                    grG1.XMax = newLimit
+                    grG1.XDisplayMax = newLimit
                     grG1.XDisplayMin = grG1.XMin
                     ' graphIntervalX is the window width in days, reused by the scroll bar as the
                     ' page width.
@@ -288,14 +288,14 @@ Partial Public Class frmStorico
                 End Try
             Case txtXMin.Name
                 Try
-                    Dim rtfms_Date As Date
-                    rtfms_Date = CDate(txtXMin.Text)
-                    rtfms = rtfms_Date.ToOADate
-                    If rtfms > grG1.XMax Then Exit Select
-                    If rtfms < dataReaded.dateFirst.ToOADate Then rtfms = dataReaded.dateFirst.ToOADate
-                    LoadAfterDateChange(rtfms, grG1.XMax)
-                    grG1.XMin = rtfms
-                    grG1.XDisplayMin = rtfms
+                    Dim limitDate As Date
+                    limitDate = CDate(txtXMin.Text)
+                    newLimit = limitDate.ToOADate
+                    If newLimit > grG1.XMax Then Exit Select
+                    If newLimit < dataReaded.dateFirst.ToOADate Then newLimit = dataReaded.dateFirst.ToOADate
+                    LoadAfterDateChange(newLimit, grG1.XMax)
+                    grG1.XMin = newLimit
+                    grG1.XDisplayMin = newLimit
                     grG1.XDisplayMax = grG1.XMax
                     historicLimits.graphIntervalX = grG1.XMax - grG1.XMin
                 Catch ex As Exception
@@ -312,11 +312,11 @@ Partial Public Class frmStorico
         ' Keeps a full page inside the scroll range. A negative result, when LargeChange exceeds
         ' Maximum, gives 0.
         If sbTime.Value + sbTime.LargeChange > sbTime.Maximum Then
-            Dim XX As Integer = sbTime.Maximum - sbTime.LargeChange
-            If XX < 0 Then
+            Dim lastPageStart As Integer = sbTime.Maximum - sbTime.LargeChange
+            If lastPageStart < 0 Then
                 sbTime.Value = 0
             Else
-                sbTime.Value = XX
+                sbTime.Value = lastPageStart
             End If
         End If
         ' While a mouse button is held, for example while dragging the thumb, no reload happens.

@@ -13,7 +13,7 @@ Partial Class frmStorico
     Private Pulsanti As ListaPulsanti
     Private mousePos As System.Drawing.Point = New System.Drawing.Point
     Private lblSender As System.Windows.Forms.Label = New System.Windows.Forms.Label
-    Private axisLmt As axixLimit
+    Private axisLmt As axisLimit
     Private DateChangingAlreadyDone As Boolean = False
     Private navEnabled As Boolean
     Public selectedVar As Integer
