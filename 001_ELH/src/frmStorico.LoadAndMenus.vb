@@ -293,7 +293,7 @@ Partial Public Class frmStorico
                     .DefaultPageSettings.Color = True
                 End If
 
-                .PrinterSettings.Copies = CType(1, Int16)
+                .PrinterSettings.Copies = 1
 
                 ' A4 is chosen only if the printer lists it; otherwise the printer's default paper
                 ' stays.
@@ -504,14 +504,11 @@ Partial Public Class frmStorico
 
     '... LEGENDA
     Private Sub mnuStoricoLegenda_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStoricoLegenda.Click
-        ' e2 is never assigned, so Nothing is passed as the event args.
-        Dim e2 As System.EventArgs
-
         ' The statistics must be hidden before the legend is unchecked, because
         ' mnuStoricoData_Click exits at once when the legend is off.
         If mnuStoricoLegenda.Checked Then
             If mnuStoricoData.Checked Then
-                mnuStoricoData_Click(mnuStoricoData, e2)
+                mnuStoricoData_Click(mnuStoricoData, Nothing)
             End If
             mnuStoricoLegenda.Checked = False
         Else

@@ -239,16 +239,11 @@ Public Class frmTrendOpt
     End Sub
 
     Private Sub twParamsAdded_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles twParamsAdded.DoubleClick
-        Dim args As System.EventArgs
-
-        ' args is Nothing; the click handlers do not read it.
-        btRemove_Click(btRemove, args)
+        btRemove_Click(btRemove, Nothing)
     End Sub
 
     Private Sub twParams_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles twParams.DoubleClick
-        Dim args As System.EventArgs
-
-        btAdd_Click(btAdd, args)
+        btAdd_Click(btAdd, Nothing)
     End Sub
 
     ' *********************** Ridefinizione Eventi dei TreeView ****************************************
