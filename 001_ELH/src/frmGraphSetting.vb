@@ -65,8 +65,8 @@ Public Class frmGraphSetting
         ' Bounds shrink as decimals are added: index 2 ("0.00") gives max 9999/100 = 99.99 and min
         ' -1999/100 = -19.99. This relies on the combo items being listed in order of decimal
         ' count.
-        max = 9999 / (10 ^ cbFormatY.SelectedIndex)
-        min = (-1999 / (10 ^ cbFormatY.SelectedIndex))
+        max = Main.graphLimits.MAXIMUM_Y / (10 ^ cbFormatY.SelectedIndex)
+        min = (Main.graphLimits.MINIMUM_Y / (10 ^ cbFormatY.SelectedIndex))
         Try
             ' Dispatch is by control Name through late binding, so renaming a control silently
             ' skips its branch.

@@ -101,7 +101,7 @@ Partial Public Class frmStorico
                 Dim val As String
                 ' Indexes 0 to 11 are both the variable slots and the trend indexes passed to
                 ' cstCursorValue.
-                For i = 0 To 11
+                For i = 0 To NUMERO_VARIABILI_TREND - 1
                     If Main.Variabile(i).Used Then
                         If Main.Variabile(i).Type = Main.VariableType.Analog Then
                             cursorText &= Format$(grG1.cstCursorValue(i), historicLimits.graphFormatY) & " = " & Main.Variabile(i).Name & ch
@@ -233,8 +233,8 @@ Partial Public Class frmStorico
         ' Clamp range follows the number of decimals shown, e.g. "0.0" allows -199.9 to 999.9.
         Select Case historicLimits.graphFormatY
             Case "0"
-                limitMax = 9999
-                limitMin = -1999
+                limitMax = graphLimits.MAXIMUM_Y
+                limitMin = graphLimits.MINIMUM_Y
             Case "0.0"
                 limitMax = 999.9
                 limitMin = -199.9

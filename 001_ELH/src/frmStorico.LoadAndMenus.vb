@@ -97,14 +97,12 @@ Partial Public Class frmStorico
         CancellaStatistiche()
 
         historicLimits.graphFirstX = Date.Now
-        ' The X axis uses OLE Automation dates, counted in days, so 10 / 60 / 24 is about 0.00694
-        ' of a day, which is 10 minutes.
-        historicLimits.graphIntervalX = (10 / 60 / 24)
-        historicLimits.graphMaxY = 1000.0
-        historicLimits.graphMinY = 0.0
-        historicLimits.graphMaxVisY = 1000.0
-        historicLimits.graphMinVisY = 0.0
-        historicLimits.graphFormatY = "0"
+        historicLimits.graphIntervalX = graphLimits.DEF_INTERVAL_X
+        historicLimits.graphMaxY = graphLimits.DEF_MAXIMUM_Y
+        historicLimits.graphMinY = graphLimits.DEF_MINIMUM_Y
+        historicLimits.graphMaxVisY = graphLimits.DEF_MAXIMUM_Y
+        historicLimits.graphMinVisY = graphLimits.DEF_MINIMUM_Y
+        historicLimits.graphFormatY = graphLimits.FORMAT_Y
 
         pnlProgress.BringToFront()
 
@@ -175,7 +173,7 @@ Partial Public Class frmStorico
         Select Case historicLimits.graphFormatY
             ' Any other format leaves both limits at 0, so the clamp below would pin a positive
             ' maximum and a negative minimum to 0.
-            Case "0" : maxminHard = 9999.0 : minmaxHard = -1999.0
+            Case "0" : maxminHard = graphLimits.MAXIMUM_Y : minmaxHard = graphLimits.MINIMUM_Y
             Case "0.0" : maxminHard = 999.9 : minmaxHard = -199.9
             Case "0.00" : maxminHard = 99.99 : minmaxHard = -19.99
             Case "0.000" : maxminHard = 9.999 : minmaxHard = -1.999
@@ -440,7 +438,7 @@ Partial Public Class frmStorico
         Dim maxminHard, minmaxHard As Double
 
         Select Case historicLimits.graphFormatY
-            Case "0" : maxminHard = 9999.0 : minmaxHard = -1999.0
+            Case "0" : maxminHard = graphLimits.MAXIMUM_Y : minmaxHard = graphLimits.MINIMUM_Y
             Case "0.0" : maxminHard = 999.9 : minmaxHard = -199.9
             Case "0.00" : maxminHard = 99.99 : minmaxHard = -19.99
             Case "0.000" : maxminHard = 9.999 : minmaxHard = -1.999

@@ -159,7 +159,7 @@ Public Class frmTrendOpt
         Dim index, i, j As Integer
 
         ' Clears every output slot first so that variables no longer chosen do not stay plotted.
-        For i = 0 To 11
+        For i = 0 To NUMERO_VARIABILI_TREND - 1
             Variabile(i).Used = False
             Variabile(i).Name = String.Empty
         Next
@@ -169,7 +169,7 @@ Public Class frmTrendOpt
         ' were added. Index holds the position of the name in dataReaded, and Exit For adds each
         ' recorded name once.
         For j = 0 To dataReaded.varName.Length - 1
-            For i = 0 To 11
+            For i = 0 To NUMERO_VARIABILI_TREND - 1
                 If dataReaded.varName(j) = Varia(i).Name AndAlso Varia(i).Used = True Then
                     Variabile(index).Used = True
                     Variabile(index).Index = j
@@ -205,7 +205,7 @@ Public Class frmTrendOpt
 
         If SelRootNode Is Nothing Or SelParNode Is Nothing Then Exit Sub
 
-        For chk = 0 To 11
+        For chk = 0 To NUMERO_VARIABILI_TREND - 1
             If Varia(chk).Used = True Then
                 s += 1
             End If
@@ -213,7 +213,7 @@ Public Class frmTrendOpt
         Next
 
         ' Twelve used slots (0 to 11) is the limit of plotted variables, so nothing more is added.
-        If s = 12 Then Exit Sub
+        If s = NUMERO_VARIABILI_TREND Then Exit Sub
 
         ' The clone is added before Remove detaches the original node, so the original can still
         ' be read until then.
