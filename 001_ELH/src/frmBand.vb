@@ -156,10 +156,10 @@ Public Class frmBand
 
         'aggiorno la differenza
         Try
-            Dim tempData As Double
+            Dim valueDiff As Double
             Dim diffTime As Double = 0
             lblDifference.Text = Format(Values(1, SelectedColumn()) - Values(0, SelectedColumn()), historicLimits.graphFormatY)
-            tempData = Values(1, SelectedColumn()) - Values(0, SelectedColumn())
+            valueDiff = Values(1, SelectedColumn()) - Values(0, SelectedColumn())
             ' A "---" time means that cursor was never captured since the last reset. Both the
             ' time difference and the gradient then show "---", and no division by zero happens.
             If lblStartTime.Text = "---" Or lblStopTime.Text = "---" Then
@@ -182,7 +182,7 @@ Public Class frmBand
                 Dim diffTimeInSecond As Double = diffTime / ONE_SECOND
                 'Differenza temporale tra tempo iniziale e finale in secondi
                 lblDifferenceTime.Text = days + Format(Date.FromOADate(diffTime), Main.Formats.f_TimeLong)
-                lblGradient.Text = Format(tempData / diffTimeInSecond, historicLimits.graphFormatY)
+                lblGradient.Text = Format(valueDiff / diffTimeInSecond, historicLimits.graphFormatY)
             End If
         Catch ex As Exception
         End Try
