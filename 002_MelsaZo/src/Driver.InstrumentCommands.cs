@@ -24,8 +24,8 @@ namespace MelsaZo
 			if (jumpCode || this.Is_K1P_programmer(1))
 			{
 				result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
-				bool flag = this._K1P_ReadStatus(this.InstParams[1].Address);
-				if (!flag)
+				bool readOk = this._K1P_ReadStatus(this.InstParams[1].Address);
+				if (!readOk)
 				{
 					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 				}
@@ -59,8 +59,8 @@ namespace MelsaZo
 						if (programNumber > 1 | program.firstNoProgrammedSegment > 8)
 						{
 							Thread.Sleep(500);
-							flag = this._K1P_ReadMultiProgramOption(this.InstParams[1].Address);
-							if (!flag)
+							readOk = this._K1P_ReadMultiProgramOption(this.InstParams[1].Address);
+							if (!readOk)
 							{
 								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
@@ -76,8 +76,8 @@ namespace MelsaZo
 						if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 						{
 							Thread.Sleep(500);
-							flag = this._K1P_ReadSetPointLimits(this.InstParams[1].Address);
-							if (!flag)
+							readOk = this._K1P_ReadSetPointLimits(this.InstParams[1].Address);
+							if (!readOk)
 							{
 								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
@@ -159,8 +159,8 @@ namespace MelsaZo
 			if (jumpCode || this.Is_K1P_programmer(1))
 			{
 				result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
-				bool flag = this._K1P_WriteProgram_S2(this.InstParams[1].Address, programNumber, program);
-				if (!flag)
+				bool written = this._K1P_WriteProgram_S2(this.InstParams[1].Address, programNumber, program);
+				if (!written)
 				{
 					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
 				}
@@ -184,8 +184,8 @@ namespace MelsaZo
 			if (jumpCode || this.Is_K1P_programmer(1))
 			{
 				result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
-				bool flag = this._K1P_WriteProgram_S3(this.InstParams[1].Address, programNumber, program, prgStep);
-				if (!flag)
+				bool written = this._K1P_WriteProgram_S3(this.InstParams[1].Address, programNumber, program, prgStep);
+				if (!written)
 				{
 					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
 				}
@@ -204,7 +204,7 @@ namespace MelsaZo
 			int segment = 0;
 			Driver.strctr_Program_K1P readProgram = default(Driver.strctr_Program_K1P);
 			Driver.enID.K1P_WriteProgram_ErrorFlags k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
-			bool flag = false;
+			bool readOk = false;
 			Driver.strctr_K1PWriteProgram_FeedBack result;
 			result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 			if (jumpCode || this.Is_K1P_programmer(1))
@@ -224,23 +224,23 @@ namespace MelsaZo
 				switch (programNumber)
 				{
 				case 1:
-					flag = this._K1P_ReadProgram_1(this.InstParams[1].Address);
+					readOk = this._K1P_ReadProgram_1(this.InstParams[1].Address);
 					break;
 				case 2:
-					flag = this._K1P_ReadProgram_2(this.InstParams[1].Address);
+					readOk = this._K1P_ReadProgram_2(this.InstParams[1].Address);
 					break;
 				case 3:
-					flag = this._K1P_ReadProgram_3(this.InstParams[1].Address);
+					readOk = this._K1P_ReadProgram_3(this.InstParams[1].Address);
 					break;
 				case 4:
-					flag = this._K1P_ReadProgram_4(this.InstParams[1].Address);
+					readOk = this._K1P_ReadProgram_4(this.InstParams[1].Address);
 					break;
 				}
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				if (!flag)
+				if (!readOk)
 				{
 					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 				}
@@ -332,8 +332,8 @@ namespace MelsaZo
 			if (jumpCode || this.Is_K1P_programmer(1))
 			{
 				this.comUsed = true;
-				bool flag = this._K1P_ReadStatus(this.InstParams[1].Address);
-				if (!flag)
+				bool readOk = this._K1P_ReadStatus(this.InstParams[1].Address);
+				if (!readOk)
 				{
 					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 				}
@@ -361,8 +361,8 @@ namespace MelsaZo
 						if (programNumber > 1 | program.firstNoProgrammedSegment > 8)
 						{
 							Thread.Sleep(500);
-							flag = this._K1P_ReadMultiProgramOption(this.InstParams[1].Address);
-							if (!flag)
+							readOk = this._K1P_ReadMultiProgramOption(this.InstParams[1].Address);
+							if (!readOk)
 							{
 								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
@@ -378,8 +378,8 @@ namespace MelsaZo
 						if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 						{
 							Thread.Sleep(500);
-							flag = this._K1P_ReadSetPointLimits(this.InstParams[1].Address);
-							if (!flag)
+							readOk = this._K1P_ReadSetPointLimits(this.InstParams[1].Address);
+							if (!readOk)
 							{
 								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
@@ -453,23 +453,23 @@ namespace MelsaZo
 									switch (programNumber)
 									{
 									case 1:
-										flag = this._K1P_ReadProgram_1(this.InstParams[1].Address);
+										readOk = this._K1P_ReadProgram_1(this.InstParams[1].Address);
 										break;
 									case 2:
-										flag = this._K1P_ReadProgram_2(this.InstParams[1].Address);
+										readOk = this._K1P_ReadProgram_2(this.InstParams[1].Address);
 										break;
 									case 3:
-										flag = this._K1P_ReadProgram_3(this.InstParams[1].Address);
+										readOk = this._K1P_ReadProgram_3(this.InstParams[1].Address);
 										break;
 									case 4:
-										flag = this._K1P_ReadProgram_4(this.InstParams[1].Address);
+										readOk = this._K1P_ReadProgram_4(this.InstParams[1].Address);
 										break;
 									}
 									if (this.idOpenPortEachTime)
 									{
 										this.Rs.Close();
 									}
-									if (!flag)
+									if (!readOk)
 									{
 										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 									}
@@ -638,7 +638,7 @@ namespace MelsaZo
 		/// </summary>
 		public bool K1P_ManageProgram(int programNumber, Driver.enID.K1P_ProgrammerStatus programStatus)
 		{
-			bool flag = false;
+			bool ok = false;
 			bool writeProgramNumber = false;
 			if (this._ComIsBusy(5000.0, 200.0))
 			{
@@ -647,8 +647,8 @@ namespace MelsaZo
 			if (this.Is_K1P_programmer(1))
 			{
 				this.comUsed = true;
-				flag = this._K1P_ReadStatus(this.InstParams[1].Address);
-				if (!flag)
+				ok = this._K1P_ReadStatus(this.InstParams[1].Address);
+				if (!ok)
 				{
 					this.comUsed = false;
 					return false;
@@ -686,8 +686,8 @@ namespace MelsaZo
 				}
 				// Short pause after the status read before the command is sent.
 				Thread.Sleep(100);
-				flag = this._K1P_ManageProgram(this.InstParams[1].Address, programNumber, programStatus, writeProgramNumber);
-				if (!flag)
+				ok = this._K1P_ManageProgram(this.InstParams[1].Address, programNumber, programStatus, writeProgramNumber);
+				if (!ok)
 				{
 					this.comUsed = false;
 					return false;
@@ -721,7 +721,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1x_ReadOneParameter(int sAdd, string parameterName)
 		{
-			bool flag = false;
+			bool sent = false;
 			byte[] frame = new byte[6];
 			byte[] word = new byte[2];
 			if (this.idOpenPortEachTime)
@@ -745,13 +745,13 @@ namespace MelsaZo
 						frame[5] = 1;
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 						{
-							flag = this.Send(7, frame);
-							if (flag)
+							sent = this.Send(7, frame);
+							if (sent)
 							{
 								break;
 							}
 						}
-						if (!flag)
+						if (!sent)
 						{
 							throw new Exception();
 						}
@@ -780,7 +780,7 @@ namespace MelsaZo
 		
 		private float _K1x_ReadSP(int sAdd, string parameterName)
 		{
-			bool flag = false;
+			bool sent = false;
 			float result = 0f;
 			byte[] frame = new byte[6];
 			byte[] word = new byte[2];
@@ -805,13 +805,13 @@ namespace MelsaZo
 						frame[5] = 1;
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 						{
-							flag = this.Send(7, frame);
-							if (flag)
+							sent = this.Send(7, frame);
+							if (sent)
 							{
 								break;
 							}
 						}
-						if (!flag)
+						if (!sent)
 						{
 							throw new Exception();
 						}
@@ -890,7 +890,7 @@ namespace MelsaZo
 		public Driver.strctr_Recipe_K1x K1x_ReadRecipe(Driver.strctr_Recipe_K1x recipe)
 		{
 			Driver.enID.K1x_Communication_ErrorFlags k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NONE;
-			bool flag = false;
+			bool readOk = false;
 			recipe.errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 			if (this._ComIsBusy(5000.0, 200.0))
 			{
@@ -899,8 +899,8 @@ namespace MelsaZo
 			if (this.Is_K1x_controller(1))
 			{
 				this.comUsed = true;
-				flag = this._K1x_ReadRecipe(this.InstParams[1].Address, ref recipe);
-				if (!flag)
+				readOk = this._K1x_ReadRecipe(this.InstParams[1].Address, ref recipe);
+				if (!readOk)
 				{
 					k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 				}
@@ -917,7 +917,7 @@ namespace MelsaZo
 		public Driver.strctr_K1xWriteRecipe_FeedBack K1x_WriteRecipe(ref Driver.strctr_Recipe_K1x recipe)
 		{
 			Driver.enID.K1x_Communication_ErrorFlags k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NONE;
-			bool flag = false;
+			bool ok = false;
 			Driver.strctr_K1xWriteRecipe_FeedBack result = default(Driver.strctr_K1xWriteRecipe_FeedBack);
 			result.errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 			if (this._ComIsBusy(5000.0, 200.0))
@@ -927,8 +927,8 @@ namespace MelsaZo
 			if (this.Is_K1x_controller(1))
 			{
 				this.comUsed = true;
-				flag = this._K1x_ReadStatus(this.InstParams[1].Address);
-				if (!flag)
+				ok = this._K1x_ReadStatus(this.InstParams[1].Address);
+				if (!ok)
 				{
 					k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 				}
@@ -939,16 +939,16 @@ namespace MelsaZo
 				else
 				{
 					Thread.Sleep(200);
-					flag = this._K1x_WriteRecipe(this.InstParams[1].Address, ref recipe);
-					if (!flag)
+					ok = this._K1x_WriteRecipe(this.InstParams[1].Address, ref recipe);
+					if (!ok)
 					{
 						k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_RECIPE_WRITING;
 					}
 					else
 					{
 						Thread.Sleep(200);
-						flag = this._K1x_ReadRecipe(this.InstParams[1].Address, ref recipe);
-						if (!flag)
+						ok = this._K1x_ReadRecipe(this.InstParams[1].Address, ref recipe);
+						if (!ok)
 						{
 							k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 						}

@@ -2784,7 +2784,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ReadPrograms(int sAdd, int prgNumber)
 		{
-			bool flag = false;
+			bool readOk = false;
 			this.comUsed = true;
 			try
 			{
@@ -2794,13 +2794,13 @@ namespace MelsaZo
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 164, 0, 1 });
-					if (flag)
+					readOk = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 164, 0, 1 });
+					if (readOk)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!readOk)
 				{
 					throw new Exception();
 				}
@@ -2815,13 +2815,13 @@ namespace MelsaZo
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(9, new byte[] { checked((byte)sAdd), 3, 1, 159, 0, 2 });
-					if (flag)
+					readOk = this.Send(9, new byte[] { checked((byte)sAdd), 3, 1, 159, 0, 2 });
+					if (readOk)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!readOk)
 				{
 					throw new Exception();
 				}
@@ -2831,13 +2831,13 @@ namespace MelsaZo
 				{
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 241, 0, 1 });
-						if (flag)
+						readOk = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 241, 0, 1 });
+						if (readOk)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!readOk)
 					{
 						throw new Exception();
 					}
@@ -2943,61 +2943,61 @@ namespace MelsaZo
 				case 0:
 					if (this.K1Pprograms.program1.prgSegments != null)
 					{
-						flag = this._K1P_ReadProgram_1(sAdd);
-						if (!flag)
+						readOk = this._K1P_ReadProgram_1(sAdd);
+						if (!readOk)
 						{
 							throw new Exception();
 						}
 					}
 					if (this.K1Pprograms.program2.prgSegments != null)
 					{
-						flag = this._K1P_ReadProgram_2(sAdd);
-						if (!flag)
+						readOk = this._K1P_ReadProgram_2(sAdd);
+						if (!readOk)
 						{
 							throw new Exception();
 						}
 					}
 					if (this.K1Pprograms.program3.prgSegments != null)
 					{
-						flag = this._K1P_ReadProgram_3(sAdd);
-						if (!flag)
+						readOk = this._K1P_ReadProgram_3(sAdd);
+						if (!readOk)
 						{
 							throw new Exception();
 						}
 					}
 					if (this.K1Pprograms.program4.prgSegments != null)
 					{
-						flag = this._K1P_ReadProgram_4(sAdd);
-						if (!flag)
+						readOk = this._K1P_ReadProgram_4(sAdd);
+						if (!readOk)
 						{
 							throw new Exception();
 						}
 					}
 					break;
 				case 1:
-					flag = this._K1P_ReadProgram_1(sAdd);
-					if (!flag)
+					readOk = this._K1P_ReadProgram_1(sAdd);
+					if (!readOk)
 					{
 						throw new Exception();
 					}
 					break;
 				case 2:
-					flag = this._K1P_ReadProgram_2(sAdd);
-					if (!flag)
+					readOk = this._K1P_ReadProgram_2(sAdd);
+					if (!readOk)
 					{
 						throw new Exception();
 					}
 					break;
 				case 3:
-					flag = this._K1P_ReadProgram_3(sAdd);
-					if (!flag)
+					readOk = this._K1P_ReadProgram_3(sAdd);
+					if (!readOk)
 					{
 						throw new Exception();
 					}
 					break;
 				case 4:
-					flag = this._K1P_ReadProgram_4(sAdd);
-					if (!flag)
+					readOk = this._K1P_ReadProgram_4(sAdd);
+					if (!readOk)
 					{
 						throw new Exception();
 					}
@@ -3033,7 +3033,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ReadProgram_1(int sAdd)
 		{
-			bool flag = false;
+			bool sent = false;
 			int registerHigh = 3;
 			int registerLow = 232;
 			int decimals;
@@ -3041,13 +3041,13 @@ namespace MelsaZo
 			{
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
-					if (flag)
+					sent = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
@@ -3064,13 +3064,13 @@ namespace MelsaZo
 					registerLow = checked(1004 + segment * 3) % 256;
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
-						if (flag)
+						sent = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
+						if (sent)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!sent)
 					{
 						throw new Exception();
 					}
@@ -3099,7 +3099,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ReadProgram_2(int sAdd)
 		{
-			bool flag = false;
+			bool sent = false;
 			int registerHigh = 4;
 			int registerLow = 76;
 			int decimals;
@@ -3107,13 +3107,13 @@ namespace MelsaZo
 			{
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
-					if (flag)
+					sent = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
@@ -3127,13 +3127,13 @@ namespace MelsaZo
 					registerLow = checked(1104 + segment * 3) % 256;
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
-						if (flag)
+						sent = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
+						if (sent)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!sent)
 					{
 						throw new Exception();
 					}
@@ -3161,7 +3161,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ReadProgram_3(int sAdd)
 		{
-			bool flag = false;
+			bool sent = false;
 			int registerHigh = 4;
 			int registerLow = 176;
 			int decimals;
@@ -3169,13 +3169,13 @@ namespace MelsaZo
 			{
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
-					if (flag)
+					sent = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
@@ -3189,13 +3189,13 @@ namespace MelsaZo
 					registerLow = checked(1204 + segment * 3) % 256;
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
-						if (flag)
+						sent = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
+						if (sent)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!sent)
 					{
 						throw new Exception();
 					}
@@ -3223,7 +3223,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ReadProgram_4(int sAdd)
 		{
-			bool flag = false;
+			bool sent = false;
 			int registerHigh = 5;
 			int registerLow = 20;
 			int decimals;
@@ -3231,13 +3231,13 @@ namespace MelsaZo
 			{
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
-					if (flag)
+					sent = this.Send(11, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 3 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
@@ -3251,13 +3251,13 @@ namespace MelsaZo
 					registerLow = checked(1304 + segment * 3) % 256;
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
-						if (flag)
+						sent = this.Send(17, new byte[] { checked((byte)sAdd), 3, checked((byte)registerHigh), checked((byte)registerLow), 0, 6 });
+						if (sent)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!sent)
 					{
 						throw new Exception();
 					}
@@ -3286,7 +3286,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ReadSetPointLimits(int sAdd)
 		{
-			bool flag = false;
+			bool sent = false;
 			try
 			{
 				if (this.idOpenPortEachTime)
@@ -3295,13 +3295,13 @@ namespace MelsaZo
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 164, 0, 1 });
-					if (flag)
+					sent = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 164, 0, 1 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
@@ -3316,13 +3316,13 @@ namespace MelsaZo
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(9, new byte[] { checked((byte)sAdd), 3, 1, 159, 0, 2 });
-					if (flag)
+					sent = this.Send(9, new byte[] { checked((byte)sAdd), 3, 1, 159, 0, 2 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
@@ -3332,13 +3332,13 @@ namespace MelsaZo
 				{
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 241, 0, 1 });
-						if (flag)
+						sent = this.Send(7, new byte[] { checked((byte)sAdd), 3, 0, 241, 0, 1 });
+						if (sent)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!sent)
 					{
 						throw new Exception();
 					}
@@ -3387,7 +3387,7 @@ namespace MelsaZo
 		/// </summary>
 		private bool _K1P_ManageProgram(int sAdd, int programNumber, Driver.enID.K1P_ProgrammerStatus programStatus, bool writeProgramNumber)
 		{
-			bool flag = false;
+			bool sent = false;
 			try
 			{
 				if (this.idOpenPortEachTime)
@@ -3398,38 +3398,38 @@ namespace MelsaZo
 				{
 					for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 					{
-						flag = this.Send(8, new byte[] { checked((byte)sAdd), 6, 2, 119, 0, checked((byte)programNumber) });
-						if (flag)
+						sent = this.Send(8, new byte[] { checked((byte)sAdd), 6, 2, 119, 0, checked((byte)programNumber) });
+						if (sent)
 						{
 							break;
 						}
 					}
-					if (!flag)
+					if (!sent)
 					{
 						throw new Exception();
 					}
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(8, new byte[] { checked((byte)sAdd), 6, 2, 118, 0, checked((byte)(int)programStatus) });
-					if (flag)
+					sent = this.Send(8, new byte[] { checked((byte)sAdd), 6, 2, 118, 0, checked((byte)(int)programStatus) });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
-					flag = this.Send(9, new byte[] { checked((byte)sAdd), 3, 2, 118, 0, 2 });
-					if (flag)
+					sent = this.Send(9, new byte[] { checked((byte)sAdd), 3, 2, 118, 0, 2 });
+					if (sent)
 					{
 						break;
 					}
 				}
-				if (!flag)
+				if (!sent)
 				{
 					throw new Exception();
 				}
