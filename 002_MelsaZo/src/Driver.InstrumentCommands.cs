@@ -17,7 +17,7 @@ namespace MelsaZo
 		public Driver.strctr_K1PWriteProgram_FeedBack K1P_WriteProgram_S1(int programNumber, Driver.strctr_Program_K1P program, bool jumpCode = false)
 		{
 			int segment = 0;
-			Driver.enID.K1P_WriteProgram_ErrorFlags k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
+			Driver.enID.K1P_WriteProgram_ErrorFlags errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
 			Driver.strctr_K1PWriteProgram_FeedBack result;
 			result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 			// jumpCode skips the type check.
@@ -27,15 +27,15 @@ namespace MelsaZo
 				bool readOk = this._K1P_ReadStatus(this.InstParams[1].Address);
 				if (!readOk)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 				}
 				else if (this.K1PStatus.deviceStatus.deviceStatus != Driver.enID.K1x_DeviceStatus.Operative)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
 				}
 				else if (!(this.K1PStatus.deviceStatus.programmerStatus == Driver.enID.K1P_ProgrammerStatus.Idle_BuzzerSilent) & !(this.K1PStatus.deviceStatus.programmerStatus == Driver.enID.K1P_ProgrammerStatus.Idle_PulseBuzzer))
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
 				}
 				else
 				{
@@ -46,11 +46,11 @@ namespace MelsaZo
 					// line with the split read in _K1P_ReadMultiProgramOption.
 					if (programNumber > 1 & program.firstNoProgrammedSegment > 16)
 					{
-						k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
+						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
 					}
 					else if (programNumber > 2 & program.firstNoProgrammedSegment > 8)
 					{
-						k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
+						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
 					}
 					else
 					{
@@ -62,40 +62,40 @@ namespace MelsaZo
 							readOk = this._K1P_ReadMultiProgramOption(this.InstParams[1].Address);
 							if (!readOk)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
 							else if (!(programNumber == 1) & !this.K1PmultiProgramOption.isMultiprogram)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAM_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAM_NUMBER;
 							}
 							else if (program.firstNoProgrammedSegment > this.K1PmultiProgramOption.segmentsPerProgram)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
 							}
 						}
-						if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
+						if (errorFlag == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 						{
 							Thread.Sleep(500);
 							readOk = this._K1P_ReadSetPointLimits(this.InstParams[1].Address);
 							if (!readOk)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
 							else if (program.prgRepetition < 0)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
 							}
 							else if (program.prgRepetition > 9999 & program.prgRepetition != 32767)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
 							}
 							else if (program.initialSetPoint < this.K1PbaseLimits.setPointLowLimit)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
 							else if (program.initialSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f))) != 32767)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
 							else
 							{
@@ -104,17 +104,17 @@ namespace MelsaZo
 								{
 									if (program.prgSegments[segment].segmentSetPoint < this.K1PbaseLimits.setPointLowLimit)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
 									}
 									if (program.prgSegments[segment].segmentSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) != 32767)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
 									}
 									if (program.prgSegments[segment].segmentTimeEngUnit < 0 | program.prgSegments[segment].segmentTimeEngUnit > 2)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_UNIT;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_UNIT;
 										break;
 									}
 									if (program.prgSegments[segment].segmentTimeEngUnit == 2)
@@ -123,17 +123,17 @@ namespace MelsaZo
 										// other units allow 0..5999.
 										if (program.prgSegments[segment].segmentTimeValue < 0.0 | program.prgSegments[segment].segmentTimeValue > 3000.0)
 										{
-											k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
+											errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
 											break;
 										}
 									}
 									else if (program.prgSegments[segment].segmentTimeValue < 0f | program.prgSegments[segment].segmentTimeValue > 5999f)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
 										break;
 									}
 								}
-								if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
+								if (errorFlag == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 								{
 									Thread.Sleep(500);
 								}
@@ -142,7 +142,7 @@ namespace MelsaZo
 					}
 				}
 			}
-			result.errorFlag = k1P_WriteProgram_ErrorFlags;
+			result.errorFlag = errorFlag;
 			result.segmentNr = segment;
 			return result;
 		}
@@ -153,7 +153,7 @@ namespace MelsaZo
 		/// </summary>
 		public Driver.strctr_K1PWriteProgram_FeedBack K1P_WriteProgram_S2(int programNumber, Driver.strctr_Program_K1P program, bool jumpCode = false)
 		{
-			Driver.enID.K1P_WriteProgram_ErrorFlags k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
+			Driver.enID.K1P_WriteProgram_ErrorFlags errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
 			Driver.strctr_K1PWriteProgram_FeedBack result = default(Driver.strctr_K1PWriteProgram_FeedBack);
 			result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 			if (jumpCode || this.Is_K1P_programmer(1))
@@ -162,14 +162,14 @@ namespace MelsaZo
 				bool written = this._K1P_WriteProgram_S2(this.InstParams[1].Address, programNumber, program);
 				if (!written)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
 				}
 				else
 				{
 					Thread.Sleep(500);
 				}
 			}
-			result.errorFlag = k1P_WriteProgram_ErrorFlags;
+			result.errorFlag = errorFlag;
 			return result;
 		}
 		
@@ -178,7 +178,7 @@ namespace MelsaZo
 		/// </summary>
 		public Driver.strctr_K1PWriteProgram_FeedBack K1P_WriteProgram_S3(int programNumber, Driver.strctr_Program_K1P program, int prgStep, bool jumpCode = false)
 		{
-			Driver.enID.K1P_WriteProgram_ErrorFlags k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
+			Driver.enID.K1P_WriteProgram_ErrorFlags errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
 			Driver.strctr_K1PWriteProgram_FeedBack result;
 			result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 			if (jumpCode || this.Is_K1P_programmer(1))
@@ -187,10 +187,10 @@ namespace MelsaZo
 				bool written = this._K1P_WriteProgram_S3(this.InstParams[1].Address, programNumber, program, prgStep);
 				if (!written)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
 				}
 			}
-			result.errorFlag = k1P_WriteProgram_ErrorFlags;
+			result.errorFlag = errorFlag;
 			result.segmentNr = 0;
 			return result;
 		}
@@ -203,7 +203,7 @@ namespace MelsaZo
 		{
 			int segment = 0;
 			Driver.strctr_Program_K1P readProgram = default(Driver.strctr_Program_K1P);
-			Driver.enID.K1P_WriteProgram_ErrorFlags k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
+			Driver.enID.K1P_WriteProgram_ErrorFlags errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
 			bool readOk = false;
 			Driver.strctr_K1PWriteProgram_FeedBack result;
 			result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
@@ -242,7 +242,7 @@ namespace MelsaZo
 				}
 				if (!readOk)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 				}
 				else
 				{
@@ -263,11 +263,11 @@ namespace MelsaZo
 					}
 					if (program.prgRepetition != readProgram.prgRepetition)
 					{
-						k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 					}
 					else if (checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.initialSetPoint * 10f))))
 					{
-						k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 					}
 					else
 					{
@@ -278,7 +278,7 @@ namespace MelsaZo
 							{
 								if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentSetPoint * 10f))))
 								{
-									k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 									break;
 								}
 								// Segments after the end marker are not compared.
@@ -288,12 +288,12 @@ namespace MelsaZo
 								}
 								if (program.prgSegments[segment].segmentTimeEngUnit != readProgram.prgSegments[segment].segmentTimeEngUnit)
 								{
-									k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 									break;
 								}
 								if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentTimeValue * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentTimeValue * 10f))))
 								{
-									k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 									break;
 								}
 							}
@@ -309,7 +309,7 @@ namespace MelsaZo
 			}
 			// Clears comUsed even though this method did not set it.
 			this.comUsed = false;
-			result.errorFlag = k1P_WriteProgram_ErrorFlags;
+			result.errorFlag = errorFlag;
 			result.segmentNr = segment;
 			return result;
 		}
@@ -322,7 +322,7 @@ namespace MelsaZo
 		{
 			int segment = 0;
 			Driver.strctr_Program_K1P readProgram = default(Driver.strctr_Program_K1P);
-			Driver.enID.K1P_WriteProgram_ErrorFlags k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
+			Driver.enID.K1P_WriteProgram_ErrorFlags errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NONE;
 			Driver.strctr_K1PWriteProgram_FeedBack result = default(Driver.strctr_K1PWriteProgram_FeedBack);
 			result.errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 			if (this._ComIsBusy(5000.0, 200.0))
@@ -335,26 +335,26 @@ namespace MelsaZo
 				bool readOk = this._K1P_ReadStatus(this.InstParams[1].Address);
 				if (!readOk)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 				}
 				else if (this.K1PStatus.deviceStatus.deviceStatus != Driver.enID.K1x_DeviceStatus.Operative)
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
 				}
 				else if (!(this.K1PStatus.deviceStatus.programmerStatus == Driver.enID.K1P_ProgrammerStatus.Idle_BuzzerSilent) & !(this.K1PStatus.deviceStatus.programmerStatus == Driver.enID.K1P_ProgrammerStatus.Idle_PulseBuzzer))
 				{
-					k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
+					errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAMMER_STATUS;
 				}
 				else
 				{
 					this.K1PmultiProgramOption.segmentsPerProgram = 8;
 					if (programNumber > 1 & program.firstNoProgrammedSegment > 16)
 					{
-						k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
+						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
 					}
 					else if (programNumber > 2 & program.firstNoProgrammedSegment > 8)
 					{
-						k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
+						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
 					}
 					else
 					{
@@ -364,40 +364,40 @@ namespace MelsaZo
 							readOk = this._K1P_ReadMultiProgramOption(this.InstParams[1].Address);
 							if (!readOk)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
 							else if (!(programNumber == 1) & !this.K1PmultiProgramOption.isMultiprogram)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAM_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_PROGRAM_NUMBER;
 							}
 							else if (program.firstNoProgrammedSegment > this.K1PmultiProgramOption.segmentsPerProgram)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SEGMENTS_NUMBER;
 							}
 						}
-						if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
+						if (errorFlag == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 						{
 							Thread.Sleep(500);
 							readOk = this._K1P_ReadSetPointLimits(this.InstParams[1].Address);
 							if (!readOk)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 							}
 							else if (program.prgRepetition < 0)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
 							}
 							else if (program.prgRepetition > 9999 & program.prgRepetition != 32767)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_REPETITIONS_NUMBER;
 							}
 							else if (program.initialSetPoint < this.K1PbaseLimits.setPointLowLimit)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
 							else if (program.initialSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f))) != 32767)
 							{
-								k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
+								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
 							else
 							{
@@ -406,38 +406,38 @@ namespace MelsaZo
 								{
 									if (program.prgSegments[segment].segmentSetPoint < this.K1PbaseLimits.setPointLowLimit)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
 									}
 									if (program.prgSegments[segment].segmentSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) != 32767)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
 									}
 									if (program.prgSegments[segment].segmentTimeEngUnit < 0 | program.prgSegments[segment].segmentTimeEngUnit > 2)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_UNIT;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_UNIT;
 										break;
 									}
 									if (program.prgSegments[segment].segmentTimeEngUnit == 2)
 									{
 										if (program.prgSegments[segment].segmentTimeValue < 0.0 | program.prgSegments[segment].segmentTimeValue > 3000.0)
 										{
-											k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
+											errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
 											break;
 										}
 									}
 									else if (program.prgSegments[segment].segmentTimeValue < 0f | program.prgSegments[segment].segmentTimeValue > 5999f)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_TIME_VALUE;
 										break;
 									}
 								}
-								if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE && !this.__K1P_WriteProgram(this.InstParams[1].Address, programNumber, program))
+								if (errorFlag == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE && !this.__K1P_WriteProgram(this.InstParams[1].Address, programNumber, program))
 								{
-									k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
+									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_PROGRAM_WRITING;
 								}
-								if (k1P_WriteProgram_ErrorFlags == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
+								if (errorFlag == Driver.enID.K1P_WriteProgram_ErrorFlags.NONE)
 								{
 									Thread.Sleep(500);
 									Thread.Sleep(1000);
@@ -471,7 +471,7 @@ namespace MelsaZo
 									}
 									if (!readOk)
 									{
-										k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
+										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.NO_CONNECTION;
 									}
 									else
 									{
@@ -492,11 +492,11 @@ namespace MelsaZo
 										}
 										if (program.prgRepetition != readProgram.prgRepetition)
 										{
-											k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+											errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 										}
 										else if (checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.initialSetPoint * 10f))))
 										{
-											k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+											errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 										}
 										else
 										{
@@ -507,7 +507,7 @@ namespace MelsaZo
 												{
 													if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentSetPoint * 10f))))
 													{
-														k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+														errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 														break;
 													}
 													if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) == 32767)
@@ -516,12 +516,12 @@ namespace MelsaZo
 													}
 													if (program.prgSegments[segment].segmentTimeEngUnit != readProgram.prgSegments[segment].segmentTimeEngUnit)
 													{
-														k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+														errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 														break;
 													}
 													if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentTimeValue * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentTimeValue * 10f))))
 													{
-														k1P_WriteProgram_ErrorFlags = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
+														errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 														break;
 													}
 												}
@@ -541,7 +541,7 @@ namespace MelsaZo
 				}
 			}
 			this.comUsed = false;
-			result.errorFlag = k1P_WriteProgram_ErrorFlags;
+			result.errorFlag = errorFlag;
 			result.segmentNr = segment;
 			return result;
 		}
@@ -733,12 +733,12 @@ namespace MelsaZo
 				Driver.parameter_Structure[] pStructure = this.cSstructure[1].pStructure;
 				for (int index = 0; index < pStructure.Length; index++)
 				{
-					Driver.parameter_Structure parameter_Structure = pStructure[index];
-					if (Operators.CompareString(parameter_Structure.ID, parameterName, false) == 0)
+					Driver.parameter_Structure parameter = pStructure[index];
+					if (Operators.CompareString(parameter.ID, parameterName, false) == 0)
 					{
 						frame[0] = checked((byte)sAdd);
-						frame[1] = checked((byte)parameter_Structure.ReadF);
-						word = this._NumberToByte(parameter_Structure.Register);
+						frame[1] = checked((byte)parameter.ReadF);
+						word = this._NumberToByte(parameter.Register);
 						frame[2] = word[0];
 						frame[3] = word[1];
 						frame[4] = 0;
@@ -755,8 +755,8 @@ namespace MelsaZo
 						{
 							throw new Exception();
 						}
-						float value = this.ByteToSingle(this.idReply[3], this.idReply[4], parameter_Structure.CalcDecimals);
-						this._StoreValue(parameterName, value, parameter_Structure.CalcDecimals, 1);
+						float value = this.ByteToSingle(this.idReply[3], this.idReply[4], parameter.CalcDecimals);
+						this._StoreValue(parameterName, value, parameter.CalcDecimals, 1);
 						break;
 					}
 				}
@@ -889,7 +889,7 @@ namespace MelsaZo
 		
 		public Driver.strctr_Recipe_K1x K1x_ReadRecipe(Driver.strctr_Recipe_K1x recipe)
 		{
-			Driver.enID.K1x_Communication_ErrorFlags k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NONE;
+			Driver.enID.K1x_Communication_ErrorFlags errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NONE;
 			bool readOk = false;
 			recipe.errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 			if (this._ComIsBusy(5000.0, 200.0))
@@ -902,10 +902,10 @@ namespace MelsaZo
 				readOk = this._K1x_ReadRecipe(this.InstParams[1].Address, ref recipe);
 				if (!readOk)
 				{
-					k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
+					errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 				}
 			}
-			recipe.errorFlag = k1x_Communication_ErrorFlags;
+			recipe.errorFlag = errorFlag;
 			this.comUsed = false;
 			return recipe;
 		}
@@ -916,7 +916,7 @@ namespace MelsaZo
 		/// </summary>
 		public Driver.strctr_K1xWriteRecipe_FeedBack K1x_WriteRecipe(ref Driver.strctr_Recipe_K1x recipe)
 		{
-			Driver.enID.K1x_Communication_ErrorFlags k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NONE;
+			Driver.enID.K1x_Communication_ErrorFlags errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NONE;
 			bool ok = false;
 			Driver.strctr_K1xWriteRecipe_FeedBack result = default(Driver.strctr_K1xWriteRecipe_FeedBack);
 			result.errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
@@ -930,11 +930,11 @@ namespace MelsaZo
 				ok = this._K1x_ReadStatus(this.InstParams[1].Address);
 				if (!ok)
 				{
-					k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
+					errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 				}
 				else if (this.K1xStatus.deviceStatus != Driver.enID.K1x_DeviceStatus.Operative)
 				{
-					k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.WRONG_CONTROLLER_STATUS;
+					errorFlag = Driver.enID.K1x_Communication_ErrorFlags.WRONG_CONTROLLER_STATUS;
 				}
 				else
 				{
@@ -942,7 +942,7 @@ namespace MelsaZo
 					ok = this._K1x_WriteRecipe(this.InstParams[1].Address, ref recipe);
 					if (!ok)
 					{
-						k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_RECIPE_WRITING;
+						errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_RECIPE_WRITING;
 					}
 					else
 					{
@@ -950,11 +950,11 @@ namespace MelsaZo
 						ok = this._K1x_ReadRecipe(this.InstParams[1].Address, ref recipe);
 						if (!ok)
 						{
-							k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
+							errorFlag = Driver.enID.K1x_Communication_ErrorFlags.NO_CONNECTION;
 						}
 						else if (!this._K1x_CheckRecipe(ref recipe))
 						{
-							k1x_Communication_ErrorFlags = Driver.enID.K1x_Communication_ErrorFlags.CHECK_ERROR;
+							errorFlag = Driver.enID.K1x_Communication_ErrorFlags.CHECK_ERROR;
 						}
 						else
 						{
@@ -965,7 +965,7 @@ namespace MelsaZo
 			}
 			this.comUsed = false;
 			result.parameterName = recipe.parameterName;
-			result.errorFlag = k1x_Communication_ErrorFlags;
+			result.errorFlag = errorFlag;
 			return result;
 		}
 		
