@@ -590,7 +590,7 @@ namespace MelsaZo
 		    /// </summary>
 		    public void Open()
 		    {
-		        Driver.Rs232.DCB dCB = default(Driver.Rs232.DCB);
+		        Driver.Rs232.DCB dcb = default(Driver.Rs232.DCB);
 		        int errors = 0;
 		        // The overlapped flag is chosen at open time, so WorkingMode must be set before
 		        // Open.
@@ -605,7 +605,7 @@ namespace MelsaZo
 		                    int apiResult = Driver.Rs232.ClearCommError(this.mhRS, errors, 0);
 		                    // 12 = RXCLEAR | TXCLEAR: drops bytes left over from before the open.
 		                    apiResult = Driver.Rs232.PurgeComm(this.mhRS, 12);
-		                    apiResult = Driver.Rs232.GetCommState(this.mhRS, ref dCB);
+		                    apiResult = Driver.Rs232.GetCommState(this.mhRS, ref dcb);
 		                    string parityLetter = "NOEM";
 		                    // Parity letter by enum value: 0 N, 1 O, 2 E, 3 M.
 		                    parityLetter = parityLetter.Substring((int)this.meParity, 1);
@@ -617,12 +617,12 @@ namespace MelsaZo
 		                        this.miDataBit,
 		                        (int)this.meStopBit
 		                    });
-		                    apiResult = Driver.Rs232.BuildCommDCB(lpDef, ref dCB);
-		                    apiResult = Driver.Rs232.SetCommState(this.mhRS, ref dCB);
+		                    apiResult = Driver.Rs232.BuildCommDCB(lpDef, ref dcb);
+		                    apiResult = Driver.Rs232.SetCommState(this.mhRS, ref dcb);
 		                    if (apiResult == 0)
 		                    {
-		                        string text = this.pErr2Text(Driver.Rs232.GetLastError());
-		                        throw new CIOChannelException("Unable to set COM state0" + text);
+		                        string errorText = this.pErr2Text(Driver.Rs232.GetLastError());
+		                        throw new CIOChannelException("Unable to set COM state0" + errorText);
 		                    }
 		                    apiResult = Driver.Rs232.SetupComm(this.mhRS, this.miBufferSize, this.miBufferSize);
 		                    this.pSetTimeout();
@@ -820,13 +820,13 @@ namespace MelsaZo
 		        {
 		            return;
 		        }
-		        Driver.Rs232.COMMTIMEOUTS cOMMTIMEOUTS;
-		        cOMMTIMEOUTS.ReadIntervalTimeout = 0;
-		        cOMMTIMEOUTS.ReadTotalTimeoutMultiplier = 0;
-		        cOMMTIMEOUTS.ReadTotalTimeoutConstant = this.miTimeout;
-		        cOMMTIMEOUTS.WriteTotalTimeoutMultiplier = 10;
-		        cOMMTIMEOUTS.WriteTotalTimeoutConstant = 100;
-		        Driver.Rs232.SetCommTimeouts(this.mhRS, ref cOMMTIMEOUTS);
+		        Driver.Rs232.COMMTIMEOUTS timeouts;
+		        timeouts.ReadIntervalTimeout = 0;
+		        timeouts.ReadTotalTimeoutMultiplier = 0;
+		        timeouts.ReadTotalTimeoutConstant = this.miTimeout;
+		        timeouts.WriteTotalTimeoutMultiplier = 10;
+		        timeouts.WriteTotalTimeoutConstant = 100;
+		        Driver.Rs232.SetCommTimeouts(this.mhRS, ref timeouts);
 		    }
 		    
 		    /// <summary>
@@ -856,8 +856,8 @@ namespace MelsaZo
 		            else
 		            {
 		                this.mabtRxBuf = new byte[Bytes2Read];
-		                Driver.Rs232.OVERLAPPED oVERLAPPED = default(Driver.Rs232.OVERLAPPED);
-		                int readResult = Driver.Rs232.ReadFile(this.mhRS, this.mabtRxBuf, Bytes2Read, ref bytesRead, ref oVERLAPPED);
+		                Driver.Rs232.OVERLAPPED overlapped = default(Driver.Rs232.OVERLAPPED);
+		                int readResult = Driver.Rs232.ReadFile(this.mhRS, this.mabtRxBuf, Bytes2Read, ref bytesRead, ref overlapped);
 		                if (readResult == 0)
 		                {
 		                    throw new ApplicationException("ReadFile error " + readResult.ToString());
@@ -903,8 +903,8 @@ namespace MelsaZo
 		                // Pending input is discarded before each request so the next read sees
 		                // only this reply.
 		                Driver.Rs232.PurgeComm(this.mhRS, 12);
-		                Driver.Rs232.OVERLAPPED oVERLAPPED = default(Driver.Rs232.OVERLAPPED);
-		                int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, ref oVERLAPPED);
+		                Driver.Rs232.OVERLAPPED overlapped = default(Driver.Rs232.OVERLAPPED);
+		                int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, ref overlapped);
 		                if (writeResult == 0)
 		                {
 		                    throw new ApplicationException("Write Error - Bytes Written " + bytesWritten.ToString() + " of " + Buffer.Length.ToString());

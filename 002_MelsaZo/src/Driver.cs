@@ -911,13 +911,13 @@ namespace MelsaZo
 		{
 			get
 			{
-				int fileMajorPart = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileMajorPart;
-				string str = fileMajorPart.ToString() + ".";
-				fileMajorPart = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileMinorPart;
-				str += fileMajorPart.ToString();
-				fileMajorPart = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileBuildPart;
-				str += fileMajorPart.ToString();
-				return str;
+				int part = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileMajorPart;
+				string version = part.ToString() + ".";
+				part = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileMinorPart;
+				version += part.ToString();
+				part = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileBuildPart;
+				version += part.ToString();
+				return version;
 			}
 		}
 		
@@ -4036,20 +4036,20 @@ namespace MelsaZo
 		/// </summary>
 		private byte[] _NumberToByte(int number)
 		{
-			byte[] array = new byte[2];
+			byte[] word = new byte[2];
 			checked
 			{
 				if (number < 0)
 				{
-					array[0] = (byte)((65535 + number + 1) / 256);
-					array[1] = (byte)((65535 + number + 1) % 256);
+					word[0] = (byte)((65535 + number + 1) / 256);
+					word[1] = (byte)((65535 + number + 1) % 256);
 				}
 				else
 				{
-					array[0] = (byte)(number / 256);
-					array[1] = (byte)(number % 256);
+					word[0] = (byte)(number / 256);
+					word[1] = (byte)(number % 256);
 				}
-				return array;
+				return word;
 			}
 		}
 		
