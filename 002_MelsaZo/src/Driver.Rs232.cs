@@ -326,7 +326,7 @@ namespace MelsaZo
 		    
 		    public Rs232()
 		    {
-		        this.mhRS = -1;
+		        this.mhRS = INVALID_HANDLE_VALUE;
 		        this.miPort = 1;
 		        this.miTimeout = 1000;
 		        this.miBaudRate = 9600;
@@ -378,15 +378,15 @@ namespace MelsaZo
 		    {
 		        set
 		        {
-		            if (this.mhRS != -1)
+		            if (this.mhRS != INVALID_HANDLE_VALUE)
 		            {
 		                if (value)
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 5);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, (int)Driver.Rs232.Lines.SetDtr);
 		                }
 		                else
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 6);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, (int)Driver.Rs232.Lines.ClearDtr);
 		                }
 		            }
 		        }
@@ -413,7 +413,7 @@ namespace MelsaZo
 		    {
 		        get
 		        {
-		            return this.mhRS != -1;
+		            return this.mhRS != INVALID_HANDLE_VALUE;
 		        }
 		    }
 		    
@@ -421,7 +421,7 @@ namespace MelsaZo
 		    {
 		        get
 		        {
-		            if (this.mhRS == -1)
+		            if (this.mhRS == INVALID_HANDLE_VALUE)
 		            {
 		                throw new ApplicationException("Please initialize and open port before using this method");
 		            }
@@ -462,15 +462,15 @@ namespace MelsaZo
 		    {
 		        set
 		        {
-		            if (this.mhRS != -1)
+		            if (this.mhRS != INVALID_HANDLE_VALUE)
 		            {
 		                if (value)
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 3);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, (int)Driver.Rs232.Lines.SetRts);
 		                }
 		                else
 		                {
-		                    Driver.Rs232.EscapeCommFunction(this.mhRS, 4);
+		                    Driver.Rs232.EscapeCommFunction(this.mhRS, (int)Driver.Rs232.Lines.ClearRts);
 		                }
 		            }
 		        }
@@ -498,7 +498,7 @@ namespace MelsaZo
 		        {
 		            // 0 becomes 500 ms; the new value is applied at once if the port is open,
 		            // otherwise at the next Open.
-		            this.miTimeout = Conversions.ToInteger(Interaction.IIf(value == 0, 500, value));
+		            this.miTimeout = value == 0 ? 500 : value;
 		            this.pSetTimeout();
 		        }
 		    }
@@ -568,18 +568,18 @@ namespace MelsaZo
 		    
 		    public void ClearInputBuffer()
 		    {
-		        if (this.mhRS != -1)
+		        if (this.mhRS != INVALID_HANDLE_VALUE)
 		        {
-		            Driver.Rs232.PurgeComm(this.mhRS, 8);
+		            Driver.Rs232.PurgeComm(this.mhRS, PURGE_RXCLEAR);
 		        }
 		    }
 		    
 		    public void Close()
 		    {
-		        if (this.mhRS != -1)
+		        if (this.mhRS != INVALID_HANDLE_VALUE)
 		        {
 		            Driver.Rs232.CloseHandle(this.mhRS);
-		            this.mhRS = -1;
+		            this.mhRS = INVALID_HANDLE_VALUE;
 		        }
 		    }
 		    
@@ -594,17 +594,17 @@ namespace MelsaZo
 		        int errors = 0;
 		        // The overlapped flag is chosen at open time, so WorkingMode must be set before
 		        // Open.
-		        int flags = Convert.ToInt32(RuntimeHelpers.GetObjectValue(Interaction.IIf(this.meMode == Driver.Rs232.Mode.Overlapped, 1073741824, 0)));
+		        int flags = this.meMode == Driver.Rs232.Mode.Overlapped ? FILE_FLAG_OVERLAPPED : 0;
 		        if (this.miPort > 0)
 		        {
 		            try
 		            {
-		                this.mhRS = Driver.Rs232.CreateFile("COM" + this.miPort.ToString(), -1073741824, 0, 0, 3, flags, 0);
-		                if (this.mhRS != -1)
+		                this.mhRS = Driver.Rs232.CreateFile("COM" + this.miPort.ToString(), GENERIC_READ | GENERIC_WRITE, 0, 0, OPEN_EXISTING, flags, 0);
+		                if (this.mhRS != INVALID_HANDLE_VALUE)
 		                {
 		                    int apiResult = Driver.Rs232.ClearCommError(this.mhRS, errors, 0);
-		                    // 12 = RXCLEAR | TXCLEAR: drops bytes left over from before the open.
-		                    apiResult = Driver.Rs232.PurgeComm(this.mhRS, 12);
+		                    // Drops bytes left over from before the open.
+		                    apiResult = Driver.Rs232.PurgeComm(this.mhRS, PURGE_RXCLEAR | PURGE_TXCLEAR);
 		                    apiResult = Driver.Rs232.GetCommState(this.mhRS, ref dcb);
 		                    string parityLetter = "NOEM";
 		                    // Parity letter by enum value: 0 N, 1 O, 2 E, 3 M.
@@ -708,7 +708,7 @@ namespace MelsaZo
 		        if (this.mbWaitOnRead)
 		        {
 		            int waitResult = Driver.Rs232.WaitForSingleObject(this.muOverlapped.hEvent, this.miTimeout);
-		            if (waitResult == 0)
+		            if (waitResult == WAIT_OBJECT_0)
 		            {
 		                if (Driver.Rs232.GetOverlappedResult(this.mhRS, this.mpOverlapped, ref bytesRead, 0) == 0)
 		                {
@@ -761,7 +761,7 @@ namespace MelsaZo
 		        {
 		            throw new ApplicationException("Error creating event for overlapped write.");
 		        }
-		        Driver.Rs232.PurgeComm(this.mhRS, 12);
+		        Driver.Rs232.PurgeComm(this.mhRS, PURGE_RXCLEAR | PURGE_TXCLEAR);
 		        this.mbWaitOnWrite = true;
 		        bool result = false;
 		        int bytesWritten = 0;
@@ -782,8 +782,8 @@ namespace MelsaZo
 		                this.mbWaitOnWrite = false;
 		                throw new ArgumentException("Overlapped Read Error: " + this.pErr2Text(lastError));
 		            }
-		            int waitResult = Driver.Rs232.WaitForSingleObject(this.muOverlappedW.hEvent, -1);
-		            if (waitResult == 0)
+		            int waitResult = Driver.Rs232.WaitForSingleObject(this.muOverlappedW.hEvent, INFINITE);
+		            if (waitResult == WAIT_OBJECT_0)
 		            {
 		                if (Driver.Rs232.GetOverlappedResult(this.mhRS, overlapped, ref bytesWritten, 0) == 0)
 		                {
@@ -816,7 +816,7 @@ namespace MelsaZo
 		    /// </summary>
 		    private void pSetTimeout()
 		    {
-		        if (this.mhRS == -1)
+		        if (this.mhRS == INVALID_HANDLE_VALUE)
 		        {
 		            return;
 		        }
@@ -842,7 +842,7 @@ namespace MelsaZo
 		        {
 		            Bytes2Read = this.miBufferSize;
 		        }
-		        if (this.mhRS == -1)
+		        if (this.mhRS == INVALID_HANDLE_VALUE)
 		        {
 		            throw new ApplicationException("Please initialize and open port before using this method");
 		        }
@@ -884,7 +884,7 @@ namespace MelsaZo
 		    
 		    public void Write(byte[] Buffer)
 		    {
-		        if (this.mhRS == -1)
+		        if (this.mhRS == INVALID_HANDLE_VALUE)
 		        {
 		            throw new ApplicationException("Please initialize and open port before using this method");
 		        }
@@ -902,7 +902,7 @@ namespace MelsaZo
 		            {
 		                // Pending input is discarded before each request so the next read sees
 		                // only this reply.
-		                Driver.Rs232.PurgeComm(this.mhRS, 12);
+		                Driver.Rs232.PurgeComm(this.mhRS, PURGE_RXCLEAR | PURGE_TXCLEAR);
 		                Driver.Rs232.OVERLAPPED overlapped = default(Driver.Rs232.OVERLAPPED);
 		                int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, ref overlapped);
 		                if (writeResult == 0)

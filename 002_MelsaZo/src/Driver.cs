@@ -689,7 +689,7 @@ namespace MelsaZo
 			}
 			set
 			{
-				this.TimerInt.Interval = Conversions.ToDouble(Interaction.IIf(value < 5.0, 5000, value * 1000.0));
+				this.TimerInt.Interval = value < 5.0 ? 5000.0 : value * 1000.0;
 			}
 		}
 		
@@ -1002,7 +1002,7 @@ namespace MelsaZo
 			set
 			{
 				// Retry count is at least 1, so every frame is sent at least once.
-				this.idRetryNumber = Conversions.ToInteger(Interaction.IIf(value < 1, 1, value));
+				this.idRetryNumber = value < 1 ? 1 : value;
 			}
 		}
 		
@@ -1015,7 +1015,7 @@ namespace MelsaZo
 			set
 			{
 				// 0 is replaced by 500 ms; other values pass through unchanged.
-				this.Rs.Timeout = Conversions.ToInteger(Interaction.IIf(value == 0, 500, value));
+				this.Rs.Timeout = value == 0 ? 500 : value;
 			}
 		}
 		
@@ -1028,7 +1028,7 @@ namespace MelsaZo
 			set
 			{
 				// At least 1 error, so a single failure can already mark the values as "ERR".
-				this.idMaxCommunicationErrors = Conversions.ToInteger(Interaction.IIf(value < 1, 1, value));
+				this.idMaxCommunicationErrors = value < 1 ? 1 : value;
 			}
 		}
 		
