@@ -298,10 +298,8 @@ namespace MelsaZo
 								}
 							}
 						}
-						catch (Exception ex)
+						catch (Exception)
 						{
-							ProjectData.SetProjectError(ex);
-							ProjectData.ClearProjectError();
 						}
 						this.comUsed = false;
 					}
@@ -526,10 +524,8 @@ namespace MelsaZo
 													}
 												}
 											}
-											catch (Exception ex)
+											catch (Exception)
 											{
-												ProjectData.SetProjectError(ex);
-												ProjectData.ClearProjectError();
 											}
 											this.comUsed = false;
 										}
@@ -761,14 +757,12 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -820,14 +814,12 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return result;
 			}
 			if (this.idOpenPortEachTime)

@@ -634,7 +634,6 @@ namespace MelsaZo
 		            }
 		            catch (Exception ex)
 		            {
-		                ProjectData.SetProjectError(ex);
 		                this.Close();
 		                throw new CIOChannelException(ex.Message, ex);
 		            }
@@ -876,7 +875,6 @@ namespace MelsaZo
 		        }
 		        catch (Exception ex)
 		        {
-		            ProjectData.SetProjectError(ex);
 		            throw new ApplicationException("Read Error: " + ex.Message, ex);
 		        }
 		        return result;
@@ -889,32 +887,24 @@ namespace MelsaZo
 		            throw new ApplicationException("Please initialize and open port before using this method");
 		        }
 		        int bytesWritten = 0;
-		        try
+		        if (this.meMode == Driver.Rs232.Mode.Overlapped)
 		        {
-		            if (this.meMode == Driver.Rs232.Mode.Overlapped)
+		            if (this.pHandleOverlappedWrite(Buffer))
 		            {
-		                if (this.pHandleOverlappedWrite(Buffer))
-		                {
-		                    throw new ApplicationException("Error in overllapped write");
-		                }
-		            }
-		            else
-		            {
-		                // Pending input is discarded before each request so the next read sees
-		                // only this reply.
-		                Driver.Rs232.PurgeComm(this.mhRS, PURGE_RXCLEAR | PURGE_TXCLEAR);
-		                Driver.Rs232.OVERLAPPED overlapped = default(Driver.Rs232.OVERLAPPED);
-		                int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, ref overlapped);
-		                if (writeResult == 0)
-		                {
-		                    throw new ApplicationException("Write Error - Bytes Written " + bytesWritten.ToString() + " of " + Buffer.Length.ToString());
-		                }
+		                throw new ApplicationException("Error in overllapped write");
 		            }
 		        }
-		        catch (Exception ex)
+		        else
 		        {
-		            ProjectData.SetProjectError(ex);
-		            throw;
+		            // Pending input is discarded before each request so the next read sees
+		            // only this reply.
+		            Driver.Rs232.PurgeComm(this.mhRS, PURGE_RXCLEAR | PURGE_TXCLEAR);
+		            Driver.Rs232.OVERLAPPED overlapped = default(Driver.Rs232.OVERLAPPED);
+		            int writeResult = Driver.Rs232.WriteFile(this.mhRS, Buffer, Buffer.Length, ref bytesWritten, ref overlapped);
+		            if (writeResult == 0)
+		            {
+		                throw new ApplicationException("Write Error - Bytes Written " + bytesWritten.ToString() + " of " + Buffer.Length.ToString());
+		            }
 		        }
 		    }
 		    

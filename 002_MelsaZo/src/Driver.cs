@@ -726,40 +726,32 @@ namespace MelsaZo
 					this.cSstructure[this.cSstructureIndex].cString = new Driver.communication_String[this.cS.cString.Length];
 					Array.Copy(this.cS.cString, this.cSstructure[this.cSstructureIndex].cString, this.cS.cString.Length);
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
-					ProjectData.SetProjectError(ex);
-					ProjectData.ClearProjectError();
 				}
 				try
 				{
 					this.cSstructure[this.cSstructureIndex].pStructure = new Driver.parameter_Structure[this.cS.pStructure.Length];
 					Array.Copy(this.cS.pStructure, this.cSstructure[this.cSstructureIndex].pStructure, this.cS.pStructure.Length);
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
-					ProjectData.SetProjectError(ex);
-					ProjectData.ClearProjectError();
 				}
 				try
 				{
 					this.cSstructure[this.cSstructureIndex].dString = new Driver.decimal_String[this.cS.dString.Length];
 					Array.Copy(this.cS.dString, this.cSstructure[this.cSstructureIndex].dString, this.cS.dString.Length);
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
-					ProjectData.SetProjectError(ex);
-					ProjectData.ClearProjectError();
 				}
 				try
 				{
 					this.cSstructure[this.cSstructureIndex].dStructure = new Driver.decimal_Structure[this.cS.dStructure.Length];
 					Array.Copy(this.cS.dStructure, this.cSstructure[this.cSstructureIndex].dStructure, this.cS.dStructure.Length);
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
-					ProjectData.SetProjectError(ex);
-					ProjectData.ClearProjectError();
 				}
 				this.cSstructureUpdated = false;
 			}
@@ -864,10 +856,8 @@ namespace MelsaZo
 										this.commErrorsCnt = 0;
 									}
 								}
-								catch (Exception ex)
+								catch (Exception)
 								{
-									ProjectData.SetProjectError(ex);
-									ProjectData.ClearProjectError();
 								}
 							}
 						}
@@ -879,15 +869,13 @@ namespace MelsaZo
 						}
 					}
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
-					ProjectData.SetProjectError(ex);
 					errorViewerArgs.ErrorType = Driver.enID.errorType.CommunicationError;
 					if (this.ErrorViewerEvent != null)
 					{
 						this.ErrorViewerEvent(errorViewerArgs);
 					}
-					ProjectData.ClearProjectError();
 				}
 				if (this.AsyncReadingEvent != null)
 				{
@@ -1054,10 +1042,8 @@ namespace MelsaZo
 			{
 				this.InstParams[instrID].Address = instrumentAddress;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 			}
 		}
 		
@@ -1097,11 +1083,9 @@ namespace MelsaZo
 				this.Rs.Close();
 				result = true;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = false;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -1142,11 +1126,9 @@ namespace MelsaZo
 					this.Rs.Port = portNumber;
 					result = true;
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
-					ProjectData.SetProjectError(ex);
 					result = false;
-					ProjectData.ClearProjectError();
 				}
 			}
 			else
@@ -1164,11 +1146,9 @@ namespace MelsaZo
 				this.Rs.Close();
 				result = true;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = false;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -1440,10 +1420,8 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -1482,10 +1460,8 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -1904,11 +1880,9 @@ namespace MelsaZo
 				}
 				result = true;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = false;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -1927,11 +1901,9 @@ namespace MelsaZo
 				}
 				result = true;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = false;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -1948,11 +1920,9 @@ namespace MelsaZo
 				}
 				result = (Driver.enID.remoteStatus)this.idReply[3];
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = Driver.enID.remoteStatus.rmtStatusReturnError;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -1978,11 +1948,9 @@ namespace MelsaZo
 				}
 				result = "Sample Instruments";
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = "None";
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -2002,12 +1970,10 @@ namespace MelsaZo
 				float revision = checked(lowPart + highPart) / 100f;
 				result = revision;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				// Same number as enID.errorValues.erGeneric, returned when the read fails.
 				result = 99998f;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -2124,10 +2090,8 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -2216,14 +2180,12 @@ namespace MelsaZo
 					throw new Exception();
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -2307,14 +2269,12 @@ namespace MelsaZo
 					throw new Exception();
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -2491,14 +2451,12 @@ namespace MelsaZo
 					Thread.Sleep(delay);
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -2676,15 +2634,13 @@ namespace MelsaZo
 					break;
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
 				this.K1PStatus.areRealData = false;
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -2759,15 +2715,13 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
 				this.K1PmultiProgramOption.areRealData = false;
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3006,16 +2960,14 @@ namespace MelsaZo
 					throw new Exception();
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
 				this.K1Pprograms.areRealData = false;
 				this.comUsed = false;
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3085,10 +3037,8 @@ namespace MelsaZo
 					this.K1Pprograms.program1.prgSegments[checked(segment + 1)].segmentTimeValue = this.ByteToSingle(this.idReply[13], this.idReply[14], decimals);
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -3147,10 +3097,8 @@ namespace MelsaZo
 					this.K1Pprograms.program2.prgSegments[checked(segment + 1)].segmentTimeValue = this.ByteToSingle(this.idReply[13], this.idReply[14], decimals);
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -3209,10 +3157,8 @@ namespace MelsaZo
 					this.K1Pprograms.program3.prgSegments[checked(segment + 1)].segmentTimeValue = this.ByteToSingle(this.idReply[13], this.idReply[14], decimals);
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -3271,10 +3217,8 @@ namespace MelsaZo
 					this.K1Pprograms.program4.prgSegments[checked(segment + 1)].segmentTimeValue = this.ByteToSingle(this.idReply[13], this.idReply[14], decimals);
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -3362,15 +3306,13 @@ namespace MelsaZo
 					this.K1PbaseLimits.segmentsPerProgram = 8;
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
 				this.K1PbaseLimits.areRealData = false;
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3461,14 +3403,12 @@ namespace MelsaZo
 					break;
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3531,14 +3471,12 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3613,14 +3551,12 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3650,10 +3586,8 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			return true;
@@ -3704,14 +3638,12 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3768,15 +3700,13 @@ namespace MelsaZo
 					}
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
 				recipe.errorFlag = Driver.enID.K1x_Communication_ErrorFlags.CHECK_ERROR;
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3832,15 +3762,13 @@ namespace MelsaZo
 				}
 				this.K1xStatus.deviceRunningMode = (Driver.enID.K1x_RunningMode)status;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				if (this.idOpenPortEachTime)
 				{
 					this.Rs.Close();
 				}
 				this.K1PStatus.areRealData = false;
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			if (this.idOpenPortEachTime)
@@ -3871,11 +3799,9 @@ namespace MelsaZo
 				}
 				result = true;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = false;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -3931,11 +3857,9 @@ namespace MelsaZo
 				this.idReply = this.Rs.InputStream;
 				result = true;
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
 				result = false;
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
@@ -4071,10 +3995,8 @@ namespace MelsaZo
 					result = (float)(checked(256 * (highByte - 128) + lowByte - 32768) / Math.Pow(10.0, (double)decimals));
 				}
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				ProjectData.ClearProjectError();
 			}
 			return result;
 		}
