@@ -93,7 +93,7 @@ namespace MelsaZo
 							{
 								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
-							else if (program.initialSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f))) != 32767)
+							else if (program.initialSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((float)(program.initialSetPoint * 10f))) != 32767)
 							{
 								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
@@ -107,7 +107,7 @@ namespace MelsaZo
 										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
 									}
-									if (program.prgSegments[segment].segmentSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) != 32767)
+									if (program.prgSegments[segment].segmentSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f))) != 32767)
 									{
 										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
@@ -265,7 +265,7 @@ namespace MelsaZo
 					{
 						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 					}
-					else if (checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.initialSetPoint * 10f))))
+					else if (checked((int)Math.Round((float)(program.initialSetPoint * 10f)) != (int)Math.Round((float)(readProgram.initialSetPoint * 10f))))
 					{
 						errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 					}
@@ -276,13 +276,13 @@ namespace MelsaZo
 							int lastSegment = checked(program.firstNoProgrammedSegment - 1);
 							for (segment = 0; segment <= lastSegment; segment = checked(segment + 1))
 							{
-								if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentSetPoint * 10f))))
+								if (checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f)) != (int)Math.Round((float)(readProgram.prgSegments[segment].segmentSetPoint * 10f))))
 								{
 									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 									break;
 								}
 								// Segments after the end marker are not compared.
-								if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) == 32767)
+								if (checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f))) == 32767)
 								{
 									break;
 								}
@@ -291,7 +291,7 @@ namespace MelsaZo
 									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 									break;
 								}
-								if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentTimeValue * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentTimeValue * 10f))))
+								if (checked((int)Math.Round((float)(program.prgSegments[segment].segmentTimeValue * 10f)) != (int)Math.Round((float)(readProgram.prgSegments[segment].segmentTimeValue * 10f))))
 								{
 									errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 									break;
@@ -393,7 +393,7 @@ namespace MelsaZo
 							{
 								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
-							else if (program.initialSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f))) != 32767)
+							else if (program.initialSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((float)(program.initialSetPoint * 10f))) != 32767)
 							{
 								errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_INITIAL_SET_POINT;
 							}
@@ -407,7 +407,7 @@ namespace MelsaZo
 										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
 									}
-									if (program.prgSegments[segment].segmentSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) != 32767)
+									if (program.prgSegments[segment].segmentSetPoint > this.K1PbaseLimits.setPointHighLimit & checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f))) != 32767)
 									{
 										errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.WRONG_SET_POINT;
 										break;
@@ -492,7 +492,7 @@ namespace MelsaZo
 										{
 											errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 										}
-										else if (checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.initialSetPoint * 10f))))
+										else if (checked((int)Math.Round((float)(program.initialSetPoint * 10f)) != (int)Math.Round((float)(readProgram.initialSetPoint * 10f))))
 										{
 											errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 										}
@@ -503,12 +503,12 @@ namespace MelsaZo
 												int lastProgrammed = checked(program.firstNoProgrammedSegment - 1);
 												for (segment = 0; segment <= lastProgrammed; segment = checked(segment + 1))
 												{
-													if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentSetPoint * 10f))))
+													if (checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f)) != (int)Math.Round((float)(readProgram.prgSegments[segment].segmentSetPoint * 10f))))
 													{
 														errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 														break;
 													}
-													if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))) == 32767)
+													if (checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f))) == 32767)
 													{
 														break;
 													}
@@ -517,7 +517,7 @@ namespace MelsaZo
 														errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 														break;
 													}
-													if (checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentTimeValue * 10f)) != (int)Math.Round((double)(float)(readProgram.prgSegments[segment].segmentTimeValue * 10f))))
+													if (checked((int)Math.Round((float)(program.prgSegments[segment].segmentTimeValue * 10f)) != (int)Math.Round((float)(readProgram.prgSegments[segment].segmentTimeValue * 10f))))
 													{
 														errorFlag = Driver.enID.K1P_WriteProgram_ErrorFlags.CHECK_ERROR;
 														break;

@@ -1482,7 +1482,7 @@ namespace MelsaZo
 				this.InstParams[arrayIndex].Meas = value;
 				// A raw value above 30000 counts as an error code, e.g. with 1 decimal any value
 				// above 3000.0 shows "ERR".
-				if (value > 30000.0 / Math.Pow(10.0, (double)decimals))
+				if (value > 30000.0 / Math.Pow(10.0, decimals))
 				{
 					this.InstParams[arrayIndex].Meas_String = "ERR";
 				}
@@ -1534,7 +1534,7 @@ namespace MelsaZo
 			else if (Operators.CompareString(parameterId, "AUX_MEAS", false) == 0)
 			{
 				this.InstParams[arrayIndex].MeasAux = value;
-				if (value > 30000.0 / Math.Pow(10.0, (double)decimals))
+				if (value > 30000.0 / Math.Pow(10.0, decimals))
 				{
 					this.InstParams[arrayIndex].MeasAux_String = "ERR";
 				}
@@ -1620,7 +1620,7 @@ namespace MelsaZo
 			{
 				this.InstParams[arrayIndex].Out_1 = value;
 				// Raw -32768 is the error value; with 1 decimal it decodes to -3276.8.
-				if (value == (float)(-32768.0 / Math.Pow(10.0, (double)decimals)))
+				if (value == (float)(-32768.0 / Math.Pow(10.0, decimals)))
 				{
 					this.InstParams[arrayIndex].Out_1_String = "ERR";
 				}
@@ -1632,7 +1632,7 @@ namespace MelsaZo
 			else if (Operators.CompareString(parameterId, "OUT2", false) == 0)
 			{
 				this.InstParams[arrayIndex].Out_2 = value;
-				if (value == (float)(-32768.0 / Math.Pow(10.0, (double)decimals)))
+				if (value == (float)(-32768.0 / Math.Pow(10.0, decimals)))
 				{
 					this.InstParams[arrayIndex].Out_2_String = "ERR";
 				}
@@ -1706,7 +1706,7 @@ namespace MelsaZo
 			else if (Operators.CompareString(parameterId, "HYS", false) == 0)
 			{
 				this.InstParams[arrayIndex].Pid_Hys = value;
-				if (value == (float)(-32768.0 / Math.Pow(10.0, (double)decimals)))
+				if (value == (float)(-32768.0 / Math.Pow(10.0, decimals)))
 				{
 					this.InstParams[arrayIndex].Pid_Hys_String = "ERR";
 				}
@@ -1720,12 +1720,12 @@ namespace MelsaZo
 				this.InstParams[arrayIndex].Pid_Ti = value;
 				pidValue = this.InstParams[arrayIndex].Pid_Ti;
 				// Raw 32767 is shown as "INF", raw -32768 as "ERR".
-				if (pidValue == (float)(32767.0 / Math.Pow(10.0, (double)decimals)))
+				if (pidValue == (float)(32767.0 / Math.Pow(10.0, decimals)))
 				{
 					this.InstParams[arrayIndex].Pid_Ti_String = "INF";
 					this.InstParams[arrayIndex].Pid_Ti_ReadString = true;
 				}
-				else if (pidValue == (float)(-32768.0 / Math.Pow(10.0, (double)decimals)))
+				else if (pidValue == (float)(-32768.0 / Math.Pow(10.0, decimals)))
 				{
 					this.InstParams[arrayIndex].Pid_Ti_String = "ERR";
 					this.InstParams[arrayIndex].Pid_Ti_ReadString = true;
@@ -1734,21 +1734,21 @@ namespace MelsaZo
 				{
 					// Seconds shown as minutes.seconds, e.g. 125 gives "2.05"; both parts use the
 					// rounded value.
-					this.InstParams[arrayIndex].Pid_Ti_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Pid_Ti)) / 60L).ToString() + "." + Strings.Format(Math.Round((double)this.InstParams[arrayIndex].Pid_Ti) % 60.0, "00");
+					this.InstParams[arrayIndex].Pid_Ti_String = (checked((long)Math.Round(this.InstParams[arrayIndex].Pid_Ti)) / 60L).ToString() + "." + Strings.Format(Math.Round(this.InstParams[arrayIndex].Pid_Ti) % 60.0, "00");
 					this.InstParams[arrayIndex].Pid_Ti_ReadString = false;
 				}
 			}
 			else if (Operators.CompareString(parameterId, "TD", false) == 0)
 			{
 				this.InstParams[arrayIndex].Pid_Td = value;
-				if (value == (float)(-32768.0 / Math.Pow(10.0, (double)decimals)))
+				if (value == (float)(-32768.0 / Math.Pow(10.0, decimals)))
 				{
 					this.InstParams[arrayIndex].Pid_Td_String = "ERR";
 					this.InstParams[arrayIndex].Pid_Td_ReadString = true;
 				}
 				else
 				{
-					this.InstParams[arrayIndex].Pid_Td_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Pid_Td)) / 60L).ToString() + "." + Strings.Format(Math.Round((double)this.InstParams[arrayIndex].Pid_Td) % 60.0, "00");
+					this.InstParams[arrayIndex].Pid_Td_String = (checked((long)Math.Round(this.InstParams[arrayIndex].Pid_Td)) / 60L).ToString() + "." + Strings.Format(Math.Round(this.InstParams[arrayIndex].Pid_Td) % 60.0, "00");
 					this.InstParams[arrayIndex].Pid_Td_ReadString = false;
 				}
 			}
@@ -1836,7 +1836,7 @@ namespace MelsaZo
 				else
 				{
 					this.InstParams[arrayIndex].Timer_Value = value;
-					this.InstParams[arrayIndex].Timer_Value_String = (checked((long)Math.Round((double)this.InstParams[arrayIndex].Timer_Value)) / 60L).ToString() + "." + Strings.Format(Math.Round((double)this.InstParams[arrayIndex].Timer_Value) % 60.0, "00");
+					this.InstParams[arrayIndex].Timer_Value_String = (checked((long)Math.Round(this.InstParams[arrayIndex].Timer_Value)) / 60L).ToString() + "." + Strings.Format(Math.Round(this.InstParams[arrayIndex].Timer_Value) % 60.0, "00");
 					this.InstParams[arrayIndex].Timer_Value_ReadString = false;
 				}
 			}
@@ -1861,7 +1861,7 @@ namespace MelsaZo
 				}
 				else
 				{
-					this.InstParams[arrayIndex].Smart_Sts = (Driver.enID.Smart_Status)checked((int)Math.Round((double)value));
+					this.InstParams[arrayIndex].Smart_Sts = (Driver.enID.Smart_Status)checked((int)Math.Round(value));
 				}
 			}
 		}
@@ -1967,8 +1967,7 @@ namespace MelsaZo
 				int lowPart = (int)this.idReply[4];
 				int highPart = checked(256 * (int)this.idReply[3]);
 				// E.g. 215 gives 2.15.
-				float revision = checked(lowPart + highPart) / 100f;
-				result = revision;
+				result = checked(lowPart + highPart) / 100f;
 			}
 			catch (Exception)
 			{
@@ -2141,7 +2140,7 @@ namespace MelsaZo
 				frame[2] = word[0];
 				frame[3] = word[1];
 				// Set points travel as tenths, e.g. 123.4 becomes 1234.
-				word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f))));
+				word = this._NumberToByte(checked((int)Math.Round((float)(program.initialSetPoint * 10f))));
 				frame[4] = word[0];
 				frame[5] = word[1];
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -2225,7 +2224,7 @@ namespace MelsaZo
 					frame[4] = 0;
 					frame[5] = 3;
 					frame[6] = 6;
-					word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.prgSegments[prgStep].segmentSetPoint * 10f))));
+					word = this._NumberToByte(checked((int)Math.Round((float)(program.prgSegments[prgStep].segmentSetPoint * 10f))));
 					frame[7] = word[0];
 					frame[8] = word[1];
 					frame[9] = 0;
@@ -2233,13 +2232,13 @@ namespace MelsaZo
 					// Unit 2 is sent in tenths; other units are sent as whole numbers.
 					if (program.prgSegments[prgStep].segmentTimeEngUnit == 2)
 					{
-						word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.prgSegments[prgStep].segmentTimeValue * 10f))));
+						word = this._NumberToByte(checked((int)Math.Round((float)(program.prgSegments[prgStep].segmentTimeValue * 10f))));
 						frame[11] = word[0];
 						frame[12] = word[1];
 					}
 					else
 					{
-						word = this._NumberToByte(checked((int)Math.Round((double)program.prgSegments[prgStep].segmentTimeValue)));
+						word = this._NumberToByte(checked((int)Math.Round(program.prgSegments[prgStep].segmentTimeValue)));
 						frame[11] = word[0];
 						frame[12] = word[1];
 					}
@@ -2252,7 +2251,7 @@ namespace MelsaZo
 					word = this._NumberToByte(checked(baseRegister + 4 + prgStep * 3));
 					frame[2] = word[0];
 					frame[3] = word[1];
-					word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.prgSegments[prgStep].segmentSetPoint * 10f))));
+					word = this._NumberToByte(checked((int)Math.Round((float)(program.prgSegments[prgStep].segmentSetPoint * 10f))));
 					frame[4] = word[0];
 					frame[5] = word[1];
 				}
@@ -2307,7 +2306,7 @@ namespace MelsaZo
 				word = this._NumberToByte(baseRegister);
 				frame[2] = word[0];
 				frame[3] = word[1];
-				word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.initialSetPoint * 10f))));
+				word = this._NumberToByte(checked((int)Math.Round((float)(program.initialSetPoint * 10f))));
 				frame[4] = word[0];
 				frame[5] = word[1];
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -2358,7 +2357,7 @@ namespace MelsaZo
 						word = this._NumberToByte(checked(baseRegister + 4 + segment * 3));
 						frame[2] = word[0];
 						frame[3] = word[1];
-						word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))));
+						word = this._NumberToByte(checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f))));
 						frame[4] = word[0];
 						frame[5] = word[1];
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -2401,13 +2400,13 @@ namespace MelsaZo
 						frame[3] = word[1];
 						if (program.prgSegments[segment].segmentTimeEngUnit == 2)
 						{
-							word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentTimeValue * 10f))));
+							word = this._NumberToByte(checked((int)Math.Round((float)(program.prgSegments[segment].segmentTimeValue * 10f))));
 							frame[4] = word[0];
 							frame[5] = word[1];
 						}
 						else
 						{
-							word = this._NumberToByte(checked((int)Math.Round((double)program.prgSegments[segment].segmentTimeValue)));
+							word = this._NumberToByte(checked((int)Math.Round(program.prgSegments[segment].segmentTimeValue)));
 							frame[4] = word[0];
 							frame[5] = word[1];
 						}
@@ -2432,7 +2431,7 @@ namespace MelsaZo
 						word = this._NumberToByte(checked(baseRegister + 4 + segment * 3));
 						frame[2] = word[0];
 						frame[3] = word[1];
-						word = this._NumberToByte(checked((int)Math.Round((double)(float)(program.prgSegments[segment].segmentSetPoint * 10f))));
+						word = this._NumberToByte(checked((int)Math.Round((float)(program.prgSegments[segment].segmentSetPoint * 10f))));
 						frame[4] = word[0];
 						frame[5] = word[1];
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -2569,15 +2568,15 @@ namespace MelsaZo
 				checked
 				{
 					this.K1PStatus.deviceStatus.programmerStatus = (Driver.enID.K1P_ProgrammerStatus)status;
-					this.K1PStatus.selectedProgram = (int)Math.Round((double)this.ByteToSingle(this.idReply[5], this.idReply[6], 0));
-					this.K1PStatus.segmentExecuted = (int)Math.Round((double)this.ByteToSingle(this.idReply[7], this.idReply[8], 0));
+					this.K1PStatus.selectedProgram = (int)Math.Round(this.ByteToSingle(this.idReply[5], this.idReply[6], 0));
+					this.K1PStatus.segmentExecuted = (int)Math.Round(this.ByteToSingle(this.idReply[7], this.idReply[8], 0));
 					this.K1PStatus.setPoint = this.ByteToSingle(this.idReply[9], this.idReply[10], 1);
-					this.K1PStatus.endProgramTime.endTimeHH = (int)Math.Round((double)this.ByteToSingle(this.idReply[11], this.idReply[12], 0));
-					this.K1PStatus.endProgramTime.endTimeMM = (int)Math.Round((double)this.ByteToSingle(this.idReply[13], this.idReply[14], 0));
-					this.K1PStatus.endProgramTime.endTimeSS = (int)Math.Round((double)this.ByteToSingle(this.idReply[15], this.idReply[16], 0));
-					this.K1PStatus.endSegmentTime.endTimeHH = (int)Math.Round((double)this.ByteToSingle(this.idReply[17], this.idReply[18], 0));
-					this.K1PStatus.endSegmentTime.endTimeMM = (int)Math.Round((double)this.ByteToSingle(this.idReply[19], this.idReply[20], 0));
-					this.K1PStatus.endSegmentTime.endTimeSS = (int)Math.Round((double)this.ByteToSingle(this.idReply[21], this.idReply[22], 0));
+					this.K1PStatus.endProgramTime.endTimeHH = (int)Math.Round(this.ByteToSingle(this.idReply[11], this.idReply[12], 0));
+					this.K1PStatus.endProgramTime.endTimeMM = (int)Math.Round(this.ByteToSingle(this.idReply[13], this.idReply[14], 0));
+					this.K1PStatus.endProgramTime.endTimeSS = (int)Math.Round(this.ByteToSingle(this.idReply[15], this.idReply[16], 0));
+					this.K1PStatus.endSegmentTime.endTimeHH = (int)Math.Round(this.ByteToSingle(this.idReply[17], this.idReply[18], 0));
+					this.K1PStatus.endSegmentTime.endTimeMM = (int)Math.Round(this.ByteToSingle(this.idReply[19], this.idReply[20], 0));
+					this.K1PStatus.endSegmentTime.endTimeSS = (int)Math.Round(this.ByteToSingle(this.idReply[21], this.idReply[22], 0));
 				}
 				for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
 				{
@@ -2595,10 +2594,10 @@ namespace MelsaZo
 				}
 				checked
 				{
-					this.K1PStatus.endRepetitions = (int)Math.Round((double)this.ByteToSingle(this.idReply[3], this.idReply[4], 0));
-					this.K1PStatus.endComplPrgrTime.endTimeHH = (int)Math.Round((double)this.ByteToSingle(this.idReply[5], this.idReply[6], 0));
-					this.K1PStatus.endComplPrgrTime.endTimeMM = (int)Math.Round((double)this.ByteToSingle(this.idReply[7], this.idReply[8], 0));
-					this.K1PStatus.endComplPrgrTime.endTimeSS = (int)Math.Round((double)this.ByteToSingle(this.idReply[9], this.idReply[10], 0));
+					this.K1PStatus.endRepetitions = (int)Math.Round(this.ByteToSingle(this.idReply[3], this.idReply[4], 0));
+					this.K1PStatus.endComplPrgrTime.endTimeHH = (int)Math.Round(this.ByteToSingle(this.idReply[5], this.idReply[6], 0));
+					this.K1PStatus.endComplPrgrTime.endTimeMM = (int)Math.Round(this.ByteToSingle(this.idReply[7], this.idReply[8], 0));
+					this.K1PStatus.endComplPrgrTime.endTimeSS = (int)Math.Round(this.ByteToSingle(this.idReply[9], this.idReply[10], 0));
 				}
 				int instrument = 1;
 				this.InstParams[instrument].Dig_Inp_1 = this.K1PStatus.digitalInputStatus.digitalInput1;
@@ -3006,7 +3005,7 @@ namespace MelsaZo
 				this.K1Pprograms.program1.initialSetPoint = this.ByteToSingle(this.idReply[3], this.idReply[4], 1);
 				// Only the low byte of the segment count word is kept.
 				this.K1Pprograms.program1.firstNoProgrammedSegment = this.idReply[6];
-				this.K1Pprograms.program1.prgRepetition = checked((int)Math.Round((double)this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
+				this.K1Pprograms.program1.prgRepetition = checked((int)Math.Round(this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
 				int lastSegment = checked(this.K1Pprograms.segmentsPerProgram - 1);
 				// Steps by two segments; segmentsPerProgram is 8, 16 or 32, so segment + 1 stays
 				// inside the array.
@@ -3069,7 +3068,7 @@ namespace MelsaZo
 				}
 				this.K1Pprograms.program2.initialSetPoint = this.ByteToSingle(this.idReply[3], this.idReply[4], 1);
 				this.K1Pprograms.program2.firstNoProgrammedSegment = this.idReply[6];
-				this.K1Pprograms.program2.prgRepetition = checked((int)Math.Round((double)this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
+				this.K1Pprograms.program2.prgRepetition = checked((int)Math.Round(this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
 				int lastSegment = checked(this.K1Pprograms.segmentsPerProgram - 1);
 				for (int segment = 0; segment <= lastSegment; segment = checked(segment + 2))
 				{
@@ -3129,7 +3128,7 @@ namespace MelsaZo
 				}
 				this.K1Pprograms.program3.initialSetPoint = this.ByteToSingle(this.idReply[3], this.idReply[4], 1);
 				this.K1Pprograms.program3.firstNoProgrammedSegment = this.idReply[6];
-				this.K1Pprograms.program3.prgRepetition = checked((int)Math.Round((double)this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
+				this.K1Pprograms.program3.prgRepetition = checked((int)Math.Round(this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
 				int lastSegment = checked(this.K1Pprograms.segmentsPerProgram - 1);
 				for (int segment = 0; segment <= lastSegment; segment = checked(segment + 2))
 				{
@@ -3189,7 +3188,7 @@ namespace MelsaZo
 				}
 				this.K1Pprograms.program4.initialSetPoint = this.ByteToSingle(this.idReply[3], this.idReply[4], 1);
 				this.K1Pprograms.program4.firstNoProgrammedSegment = this.idReply[6];
-				this.K1Pprograms.program4.prgRepetition = checked((int)Math.Round((double)this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
+				this.K1Pprograms.program4.prgRepetition = checked((int)Math.Round(this.ByteToSingle(this.idReply[7], this.idReply[8], 0)));
 				int lastSegment = checked(this.K1Pprograms.segmentsPerProgram - 1);
 				for (int segment = 0; segment <= lastSegment; segment = checked(segment + 2))
 				{
@@ -3453,7 +3452,7 @@ namespace MelsaZo
 						word = this._NumberToByte(parameter.register);
 						frame[2] = word[0];
 						frame[3] = word[1];
-						word = this._NumberToByte(checked((int)Math.Round(activeValue * Math.Pow(10.0, (double)parameter.decimals))));
+						word = this._NumberToByte(checked((int)Math.Round(activeValue * Math.Pow(10.0, parameter.decimals))));
 						frame[4] = word[0];
 						frame[5] = word[1];
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -3533,7 +3532,7 @@ namespace MelsaZo
 						frame[3] = word[1];
 						// E.g. 25.5 with 1 decimal is sent as 255; negative values are sent as
 						// 16-bit two's complement by _NumberToByte.
-						word = this._NumberToByte(checked((int)Math.Round(setPointValue * Math.Pow(10.0, (double)parameter.decimals))));
+						word = this._NumberToByte(checked((int)Math.Round(setPointValue * Math.Pow(10.0, parameter.decimals))));
 						frame[4] = word[0];
 						frame[5] = word[1];
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -3579,7 +3578,7 @@ namespace MelsaZo
 				for (int index = 0; index < parameters.Length; index++)
 				{
 					Driver.strctr_Parameter_Recipe_K1x parameter = parameters[index];
-					if (parameter.toWrite && Math.Round(parameter.valueW * Math.Pow(10.0, (double)parameter.decimals)) != Math.Round(parameter.valueR * Math.Pow(10.0, (double)parameter.decimals)))
+					if (parameter.toWrite && Math.Round(parameter.valueW * Math.Pow(10.0, parameter.decimals)) != Math.Round(parameter.valueR * Math.Pow(10.0, parameter.decimals)))
 					{
 						recipe.parameterName = parameter.name;
 						throw new Exception();
@@ -3619,7 +3618,7 @@ namespace MelsaZo
 						word = this._NumberToByte(parameter.register);
 						frame[2] = word[0];
 						frame[3] = word[1];
-						word = this._NumberToByte(checked((int)Math.Round(parameter.valueW * Math.Pow(10.0, (double)parameter.decimals))));
+						word = this._NumberToByte(checked((int)Math.Round(parameter.valueW * Math.Pow(10.0, parameter.decimals))));
 						frame[4] = word[0];
 						frame[5] = word[1];
 						for (int attempt = 1; attempt <= this.idRetryNumber; attempt++)
@@ -3830,9 +3829,8 @@ namespace MelsaZo
 				}
 				while (bit <= 8);
 			}
-			byte[] frame = byteToSend;
 			// Copy into a new array two bytes longer; the caller's array is not changed.
-			frame = (byte[])Utils.CopyArray(frame, new byte[checked(byteToSend.Length + 2)]);
+			byte[] frame = (byte[])Utils.CopyArray(byteToSend, new byte[checked(byteToSend.Length + 2)]);
 			checked
 			{
 				frame[byteToSend.Length + 1] = (byte)(crc / 256);
@@ -3988,11 +3986,11 @@ namespace MelsaZo
 			{
 				if (highByte < 128)
 				{
-					result = (float)(checked(256 * highByte + lowByte) / Math.Pow(10.0, (double)decimals));
+					result = (float)(checked(256 * highByte + lowByte) / Math.Pow(10.0, decimals));
 				}
 				else
 				{
-					result = (float)(checked(256 * (highByte - 128) + lowByte - 32768) / Math.Pow(10.0, (double)decimals));
+					result = (float)(checked(256 * (highByte - 128) + lowByte - 32768) / Math.Pow(10.0, decimals));
 				}
 			}
 			catch (Exception)
